@@ -1,0 +1,39 @@
+using Autodesk.Revit.Attributes;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.UI;
+using RenreVia.BimEngine.Revit.Utility;
+using System.Web;
+using System.Windows.Forms;
+using RenreVia.BimEngine.Revit.Core.Common;
+
+namespace RenreVia.BimEngine.Revit.TransModel.Commands
+{
+    /// <summary>
+    /// 外部命令回调 - BIM论坛
+    /// </summary>
+    [Transaction(TransactionMode.Manual)]
+    public class BbsCommand : BaseCommand, IExternalCommand
+    {
+        /// <summary>
+        /// Opens the forum page in the browser with no login check or model access.
+        /// </summary>
+        Result IExternalCommand.Execute(ExternalCommandData commandData, ref string message, ElementSet elements)
+        {
+            BaseCommand.InitLogPath();
+            LogService.LogDay("======BbsCommand打开========");
+
+            Result result = Result.Succeeded;
+
+            // Comes before the AppData URL is read, so the URL below is taken after the cache has
+            // loaded.
+            LoadCache();
+
+            //打开浏览器-BIM论坛
+            BrowserHelper.OpenBrowserUrl(AppData.BdipBbsServerUrl);
+
+            return result;
+        }
+
+    }
+
+}

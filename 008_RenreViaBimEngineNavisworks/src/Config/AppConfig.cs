@@ -1,0 +1,25 @@
+using System;
+using RenreVia.BimEngine.Navisworks.Core.Model;
+
+namespace RenreVia.BimEngine.Navisworks.Config
+{
+    [Serializable]
+    public class AppConfig
+    {
+        public AppLocalConfig Local { get; set; }
+        public AppConfig()
+        {
+            Local = new AppLocalConfig();
+        }
+        public AppConfig Clone()
+        {
+            return new AppConfig()
+            {
+                Local = Local == null ? new AppLocalConfig() : Local.Clone(),
+                Tornetix = Tornetix == null ? new RenreViaEntity() : Tornetix.Clone()
+            };
+        }
+
+        public RenreViaEntity Tornetix { get; set; }
+    }
+}
