@@ -16,10 +16,10 @@ namespace RenreVia.BimEngine.Navisworks.Config
             return new AppConfig()
             {
                 Local = Local == null ? new AppLocalConfig() : Local.Clone(),
-                Tornetix = Tornetix == null ? new RenreViaEntity() : Tornetix.Clone()
+                Bdip = Bdip == null ? new RenreViaEntity() : Bdip.Clone()
             };
         }
 
-        public RenreViaEntity Tornetix { get; set; }
+        public RenreViaEntity Bdip { get; set; }
     }
 }

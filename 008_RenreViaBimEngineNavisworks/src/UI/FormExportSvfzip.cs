@@ -1166,7 +1166,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
             // extension, e.g. "C:\Models\Tower.A.nwd" gives "Tower.A".
             FormHelper.modelName = pathEntity.GetNWModelFirstOralFileName();
             String ModelNames = Path.GetFileName(FormHelper.modelName);
-            FormHelper.modelName = ModelNames.Remove(ModelNames.LastIndexOf("."));
+            FormHelper.modelName = Path.GetFileNameWithoutExtension(ModelNames);
 
             FormRename formRename = new FormRename();//创建要跳入的页面
             FormBeCareful FormBeCarefulf = new FormBeCareful();
@@ -1319,7 +1319,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
                         // Any previous package at this path is removed first, so the zip is
                         // written into an empty target.
                         FileAccessHelper.DeleteFile(SvfzipFilePath);
-                        ZipHelper.ZipFileDirectory(pathEntity.GetFullSvfZipFilePathWithOutExt(), SvfzipFilePath);
+                        ZipUtil.ZipDirectory(pathEntity.GetFullSvfZipFilePathWithOutExt(), SvfzipFilePath);
 
                         //返回待上传工程信息实体
                         if (string.IsNullOrEmpty(iccDir))
@@ -1489,7 +1489,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
         {
             if (!File.Exists(filePath)) return null;
 
-            var toolPath = SystemUtil.GetCreatePropDbToolsPath();
+            var toolPath = SystemUtil.GetNavisworkCreatePropDbToolsPath();
             if (!File.Exists(toolPath)) return null;
 
             // The path is quoted only when it contains a space, e.g. C:\My Models\a.svfzip becomes
@@ -1520,7 +1520,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
         {
             if (!File.Exists(filePath)) return null;
 
-            var toolPath = SystemUtil.GetCreateThumbnailToolsPath();
+            var toolPath = SystemUtil.GetNavisworkCreateThumbnailToolsPath();
             if (!File.Exists(toolPath)) return null;
 
             var argPath = (filePath.Contains(' ') ? "\"" + filePath + "\"" : filePath);
@@ -1575,7 +1575,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
 
                 //在原有基础进行增强，生成属性数据库进行 剖切、测量、分析
                 //usage-1 此工具目的生成属性数据库 generate db for element,floor,room,grid properties
-                string toolPath01 = SystemUtil.GetCreatePropDbToolsPath();
+                string toolPath01 = SystemUtil.GetNavisworkCreatePropDbToolsPath();
                 if (File.Exists(toolPath01))
                 {
                     // Each tool receives "-i" and the target path as two separate arguments.
@@ -1583,7 +1583,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
                 }
 
                 //usage-2 此工具目的生成预览图 generate icon
-                string toolPath02 = SystemUtil.GetCreateThumbnailToolsPath();
+                string toolPath02 = SystemUtil.GetNavisworkCreateThumbnailToolsPath();
                 if (File.Exists(toolPath02))
                 {
                     config.Addins.Add(new ExportPlugin(FeatureType.GenerateThumbnail, toolPath02, new string[] { "-i", config.TargetPath }));

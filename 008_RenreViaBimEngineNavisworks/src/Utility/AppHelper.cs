@@ -67,7 +67,7 @@ namespace RenreVia.BimEngine.Navisworks.Utility
                     }
                     // A stored value that does not decode as Base64 is treated as not yet
                     // encrypted, so it is encrypted and any cache file is rewritten to match.
-                    if(!isBase64)
+                    else if(!isBase64)
                     {
 
                         var key = "<RSAKeyValue><Modulus>5m9m14XH3oqLJ8bNGw9e4rGpXpcktv9MSkHSVFVMjHbfv+SJ5v0ubqQxa5YjLN4vc49z7SVju8s0X4gZ6AzZTn06jzWOgyPRV54Q4I0DCYadWW4Ze3e+BOtwgVU1Og3qHKn8vygoj40J6U85Z/PTJu3hN1m75Zr195ju7g9v4Hk=</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>";

@@ -6,7 +6,7 @@ using RenreVia.BimEngine.Navisworks.Properties;
 
 namespace RenreVia.BimEngine.Navisworks.Core.Api
 {
-    public class CloudTornetixApi
+    public class CloudBdipApi
     {
         /// <summary>
         /// 请求license

@@ -6,7 +6,7 @@ using RenreVia.BimEngine.Navisworks.Properties;
 
 namespace RenreVia.BimEngine.Navisworks.Core.Api
 {
-    public class TornetixApi
+    public class BdipApi
     {/// <summary>
      /// 登录
      /// </summary>
