@@ -1,9 +1,10 @@
+using std;
 using System.Runtime.InteropServices;
 
 internal partial class Module1 {
     [System.Security.SecurityCritical]
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe ju* dvg(ju* root, Obmevan.ForgeEngine.Dwf.Types.F3d.Geometry.IGeometryBufferPoint value) {
+    internal static unsafe F3dGeometryBufferPoint_ptr_* dvg(F3dGeometryBufferPoint_ptr_* root, Obmevan.ForgeEngine.Dwf.Types.F3d.Geometry.IGeometryBufferPoint value) {
         // root holds a 64-bit GCHandle value. Only the target is replaced, so the handle that
         // native code stores stays valid and unchanged.
         nint handlePtr = new System.IntPtr(*(long*)root);
@@ -13,7 +14,7 @@ internal partial class Module1 {
     }
     [System.Diagnostics.DebuggerStepThrough]
     [System.Security.SecurityCritical]
-    internal static unsafe jv* dvh(jv* root, Obmevan.ForgeEngine.Dwf.Types.F3d.Geometry.IGeometryBufferLine value) {
+    internal static unsafe F3dGeometryBufferLine_ptr_* dvh(F3dGeometryBufferLine_ptr_* root, Obmevan.ForgeEngine.Dwf.Types.F3d.Geometry.IGeometryBufferLine value) {
         nint handlePtr = new System.IntPtr(*(long*)root);
         System.Runtime.InteropServices.GCHandle handle = (System.Runtime.InteropServices.GCHandle)handlePtr;
         handle.Target = (object)value;
@@ -21,7 +22,7 @@ internal partial class Module1 {
     }
     [System.Security.SecurityCritical]
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe jw* dvi(jw* root, Obmevan.ForgeEngine.Dwf.Types.F3d.Geometry.IGeometryBufferMesh value) {
+    internal static unsafe F3dGeometryBufferMesh_ptr_* dvi(F3dGeometryBufferMesh_ptr_* root, Obmevan.ForgeEngine.Dwf.Types.F3d.Geometry.IGeometryBufferMesh value) {
         nint handlePtr = new System.IntPtr(*(long*)root);
         System.Runtime.InteropServices.GCHandle handle = (System.Runtime.InteropServices.GCHandle)handlePtr;
         handle.Target = (object)value;
@@ -29,7 +30,7 @@ internal partial class Module1 {
     }
     [System.Security.SecurityCritical]
     [System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe jx* dvj(jx* root, Obmevan.ForgeEngine.Dwf.Types.F3d.IContext value) {
+    internal static unsafe IContext_ptr_* dvj(IContext_ptr_* root, Obmevan.ForgeEngine.Dwf.Types.F3d.IContext value) {
         nint handlePtr = new System.IntPtr(*(long*)root);
         System.Runtime.InteropServices.GCHandle handle = (System.Runtime.InteropServices.GCHandle)handlePtr;
         handle.Target = (object)value;
