@@ -258,6 +258,8 @@ Partial Public Class DataOutput
         Else
 
         End If
+        g_db = New DbClass
+        g_db.DbLogin(proTJGJPath, "YOUR_DB_PASSWORD")
         db = New DbClass
         db.DbLogin(proTJGJPath, "YOUR_DB_PASSWORD")
         Dim result As Boolean = ExpExcel(savePath)
@@ -274,6 +276,8 @@ Partial Public Class DataOutput
         Else
 
         End If
+        g_db = New DbClass
+        g_db.DbLogin(proTJGJPath, "YOUR_DB_PASSWORD")
         Dim orderList As New ArrayList
         Dim getdata As New GetDataClass
         Dim qdDeView As FbQdDeView
@@ -289,8 +293,8 @@ Partial Public Class DataOutput
             End If
             Dim TQDList As ArrayList = Nothing
             qdDeView.AddFbQdDeTree(qdDeView.list, True, False, TQDList)
-            orderList.AddRange(TQDList)
             If TQDList IsNot Nothing AndAlso TQDList.Count > 0 Then
+                orderList.AddRange(TQDList)
                 ' Divisional items and measure items go to separate tables, each replaced in full.
                 InsertDataToSQLite(sqlitePath, TQDList, "FBFXQDDE")
             End If
@@ -310,8 +314,8 @@ Partial Public Class DataOutput
             End If
             Dim TQDList As ArrayList = Nothing
             qdDeView.AddFbQdDeTree(qdDeView.list, True, False, TQDList)
-            orderList.AddRange(TQDList)
             If TQDList IsNot Nothing AndAlso TQDList.Count > 0 Then
+                orderList.AddRange(TQDList)
                 InsertDataToSQLite(sqlitePath, TQDList, "CSQDDE")
             End If
         Catch ex As Exception
@@ -489,16 +493,6 @@ Partial Public Class DataOutput
             ClearData()
             Return False
         End Try
-        Try
-            Dim fs As FileStream = New FileStream(filename, FileMode.Create)
-            book.Write(fs)
-            fs.Close()
-            fs.Dispose()
-            fs = Nothing
-        Catch ex As IOException
-            ClearData()
-            Return False
-        End Try
 
         ''钢筋结果
         Dim gjdt As DataSet = Nothing
@@ -545,6 +539,16 @@ left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no"
                 CreateTJAZRows(gjdt, ele, book, printsheet, i)
             End If
         Catch ex As Exception
+        End Try
+        Try
+            Dim fs As FileStream = New FileStream(filename, FileMode.Create)
+            book.Write(fs)
+            fs.Close()
+            fs.Dispose()
+            fs = Nothing
+        Catch ex As IOException
+            ClearData()
+            Return False
         End Try
         book = Nothing
         printsheet = Nothing

@@ -471,7 +471,8 @@ Partial Public Class DataOutput
     ''' key, so Col must not already hold these keys. Both callers pass a new Collection.
     ''' </summary>
     Private Sub GetTZValue(tqd As String, ByRef Col As Collection)
-        ' Full-width semicolons are accepted as separators.
+        ' Full-width semicolons are accepted as separators. Manual entries carry no TQD.
+        If tqd Is Nothing Then tqd = ""
         tqd = tqd.Replace("；", ";")
         Dim tArray() = tqd.Split(";")
         If tArray Is Nothing OrElse Not tArray.Length = 3 Then

@@ -287,7 +287,7 @@ Partial Public Class DataOutput
                 FbFbQdView.AddZDYGCLTree(FbFbQdView.list, True, False, FbFbQdTree)
                 tztj = "实物量汇总表"
                 sheet = workbook.CreateSheet("实物量汇总表1")
-                ExcelHead(workbook, sheet, "实物量汇总表")
+                ExcelSWLHead(workbook, sheet, "实物量汇总表")
                 CreateSWLRowsByCol(FbFbQdTree, tztj, True, workbook, sheet, rowNo)
             Catch ex As Exception
                 ClearData()

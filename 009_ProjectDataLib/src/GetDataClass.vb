@@ -781,11 +781,14 @@ Public Class GetDataClass
         End If
         For Each row As DataRow In dataset.Tables(0).Rows
             ' Custom-mode manual entries. Every match is treated as a bill row with fixed floors 1
-            ' to 2.
-            If Not zdyqddeCol.Contains(row(2)) Then
+            ' to 2. zdyqddeCol is keyed by item id, so the entry's code is matched against qd_no.
+            Dim result As DataResluts = Nothing
+            For Each item As DataResluts In zdyqddeCol
+                If item.qd_no = CStr(row(2)) Then result = item : Exit For
+            Next
+            If result.qd_no Is Nothing Then
                 Continue For
             End If
-            Dim result As DataResluts = zdyqddeCol(row(2))
             result.qdde_orderid = 1
             result.Gj_name = row(0)
             result.itemid = row(1)
