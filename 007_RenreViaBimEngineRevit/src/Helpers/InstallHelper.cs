@@ -1,6 +1,8 @@
 using Autodesk.Revit.DB;
 using RenreVia.BimEngine.Revit.Core.Model;
-using RenreVia.BimEngine.Revit.Utility;
+using ZenlaVia.Core.Log;
+using ZenlaVia.Core.Model.Conf;
+using ZenlaVia.Core.Utils;
 using Microsoft.Win32;
 using System;
 

@@ -6,23 +6,23 @@ namespace RenreVia.BimEngine.Revit.Core.Api
 {
     public class ApiDefine
     {
-        public static ApiUrlMethod Login => new ApiUrlMethod(AppData.CloudBriroRexServerUrl, "user/userInfo");
-        public static ApiUrlMethod GetUserProjects => new ApiUrlMethod(AppData.TornetixModelServerUrl + "actionv1", "getUserProjects");
-        public static ApiUrlMethod GetUserProjectModelTree => new ApiUrlMethod(AppData.TornetixModelServerUrl + "actionv1", "getUserProjectModelTree");
-        public static ApiUrlMethod CreateLvmUploadTask => new ApiUrlMethod(AppData.TornetixModelServerUrl + "actionv1", "createLvmUploadTask");
-        public static ApiUrlMethod QueryLvmUploadTask => new ApiUrlMethod(AppData.TornetixModelServerUrl + "actionv1", "queryLvmUploadTask");
-        public static ApiUrlMethod UpdateLvmUploadTask => new ApiUrlMethod(AppData.TornetixModelServerUrl + "actionv1", "updateLvmUploadTask");
-        public static ApiUrlMethod UpoadTaskModelFile => new ApiUrlMethod(AppData.TornetixModelServerUrl + "uploadAction.actionup", "");
-        public static ApiUrlMethod AddTreeMenu => new ApiUrlMethod(AppData.TornetixModelServerUrl + "addTreeMenu.action6", "");
-        public static ApiUrlMethod EditTree => new ApiUrlMethod(AppData.TornetixModelServerUrl + "editTree.action9", "");
-        public static ApiUrlMethod CalculationUpload => new ApiUrlMethod(AppData.TornetixModelServerUrl + "calculationUpload.action", "");
+        public static ApiUrlMethod Login => new ApiUrlMethod(AppData.BdipModelServerUrl + "actionv1", "login");
+        public static ApiUrlMethod GetUserProjects => new ApiUrlMethod(AppData.BdipModelServerUrl + "actionv1", "getUserProjects");
+        public static ApiUrlMethod GetUserProjectModelTree => new ApiUrlMethod(AppData.BdipModelServerUrl + "actionv1", "getUserProjectModelTree");
+        public static ApiUrlMethod CreateLvmUploadTask => new ApiUrlMethod(AppData.BdipModelServerUrl + "actionv1", "createLvmUploadTask");
+        public static ApiUrlMethod QueryLvmUploadTask => new ApiUrlMethod(AppData.BdipModelServerUrl + "actionv1", "queryLvmUploadTask");
+        public static ApiUrlMethod UpdateLvmUploadTask => new ApiUrlMethod(AppData.BdipModelServerUrl + "actionv1", "updateLvmUploadTask");
+        public static ApiUrlMethod UpoadTaskModelFile => new ApiUrlMethod(AppData.BdipModelServerUrl + "uploadAction.actionup", "");
+        public static ApiUrlMethod AddTreeMenu => new ApiUrlMethod(AppData.BdipModelServerUrl + "addTreeMenu.action6", "");
+        public static ApiUrlMethod EditTree => new ApiUrlMethod(AppData.BdipModelServerUrl + "editTree.action9", "");
+        public static ApiUrlMethod CalculationUpload => new ApiUrlMethod(AppData.BdipModelServerUrl + "calculationUpload.action", "");
 
         //云平台同步第三方计价算量信息url
         public static ApiUrlMethod SdbTrunSynchro 
         {
             get 
             {
-                string modelPath = AppData.TornetixModelServerUrl.Replace("filebim","4DAnalog");
+                string modelPath = AppData.BdipModelServerUrl.Replace("filebim","4DAnalog");
                 return new ApiUrlMethod(modelPath + "sdbtrun.action", "");
             }
         }
@@ -31,7 +31,7 @@ namespace RenreVia.BimEngine.Revit.Core.Api
         {
             get
             {
-                string modelPath = AppData.TornetixModelServerUrl.Replace("filebim", "4DAnalog");
+                string modelPath = AppData.BdipModelServerUrl.Replace("filebim", "4DAnalog");
                 return new ApiUrlMethod(modelPath + "clearWorkAmountByModel.action", "");
             }
         }
@@ -40,28 +40,28 @@ namespace RenreVia.BimEngine.Revit.Core.Api
         {
             get
             {
-                string modelPath = AppData.TornetixModelServerUrl.Replace("filebim", "4DAnalog");
+                string modelPath = AppData.BdipModelServerUrl.Replace("filebim", "4DAnalog");
                 return new ApiUrlMethod($"{ modelPath }ModelAuthority_selectGlobalAuthority.action", "");
             }
         }
 
-        public static ApiUrlMethod CloudTornetixLogin => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/user/userInfo", "");
-        public static ApiUrlMethod CloudTornetixRequestLicense => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/license/master/requestLicense", "");
-        public static ApiUrlMethod CloudTornetixGetOfflineAllChildTreeNodeByUserId => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/modeltree/getOfflineAllChildTreeNodeByUserId", "");
-        public static ApiUrlMethod CloudTornetixCreatebimModelUploadTask => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/modeluploadtask/createbimModelUploadTask", "");
-        public static ApiUrlMethod CloudTornetixQuerybimModelUploadTask => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/modeluploadtask/querybimModelUploadTask", "");
-        public static ApiUrlMethod CloudTornetixUpoadTaskModelFile => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/modeluploadtask/uploadModelByRenreViaApi", "");
-        public static ApiUrlMethod CloudTornetixGotoModelPage => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/user/login", "");
-        public static ApiUrlMethod CloudTornetixCreateNewTreeNode => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/modeltree/createNewTreeNode", "");
-        public static ApiUrlMethod CloudTornetixUpdateModelTree => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/modeltree/updateModelTree", "");
-        public static ApiUrlMethod CloudTornetixGetAllChildTreeNodeByUserId => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/modeltree/getTotalSharedModel", "");
-        public static ApiUrlMethod CloudTornetixGetLvmFilePath => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/modeluploadtask/getLvmFilePath", "");
-        public static ApiUrlMethod CloudTornetixGaltaRia_GetClientToken => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/user/getClientToken", "");
-        public static ApiUrlMethod CloudTornetixCheckModelTrans => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/user/checkModelTrans", "");
-        public static ApiUrlMethod CloudTornetixGetAuthorizedTimeById => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/user/getUserInfoById", "");
-        public static ApiUrlMethod CloudTornetixUpdateHardIdById => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/user/updateHardIdById", "");
-        public static ApiUrlMethod CloudTornetixSendingSMStoPhone => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/user/smsVerifier", "");
-        public static ApiUrlMethod CloudTornetixGetVerifierCode => new ApiUrlMethod(AppData.TornetixCloudServerUrl + "/user/getVerifierCode", "");
+        public static ApiUrlMethod CloudBdipLogin => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/user/userInfo", "");
+        public static ApiUrlMethod CloudBdipRequestLicense => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/license/master/requestLicense", "");
+        public static ApiUrlMethod CloudBdipGetOfflineAllChildTreeNodeByUserId => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/modeltree/getOfflineAllChildTreeNodeByUserId", "");
+        public static ApiUrlMethod CloudBdipCreatebimModelUploadTask => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/modeluploadtask/createbimModelUploadTask", "");
+        public static ApiUrlMethod CloudBdipQuerybimModelUploadTask => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/modeluploadtask/querybimModelUploadTask", "");
+        public static ApiUrlMethod CloudBdipUpoadTaskModelFile => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/modeluploadtask/uploadModelByRenreViaApi", "");
+        public static ApiUrlMethod CloudBdipGotoModelPage => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/user/login", "");
+        public static ApiUrlMethod CloudBdipCreateNewTreeNode => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/modeltree/createNewTreeNode", "");
+        public static ApiUrlMethod CloudBdipUpdateModelTree => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/modeltree/updateModelTree", "");
+        public static ApiUrlMethod CloudBdipGetAllChildTreeNodeByUserId => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/modeltree/getTotalSharedModel", "");
+        public static ApiUrlMethod CloudBdipGetLvmFilePath => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/modeluploadtask/getLvmFilePath", "");
+        public static ApiUrlMethod CloudBdipGaltaRia_GetClientToken => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/user/getClientToken", "");
+        public static ApiUrlMethod CloudBdipCheckModelTrans => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/user/checkModelTrans", "");
+        public static ApiUrlMethod CloudBdipGetAuthorizedTimeById => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/user/getUserInfoById", "");
+        public static ApiUrlMethod CloudBdipUpdateHardIdById => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/user/updateHardIdById", "");
+        public static ApiUrlMethod CloudBdipSendingSMStoPhone => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/user/smsVerifier", "");
+        public static ApiUrlMethod CloudBdipGetVerifierCode => new ApiUrlMethod(AppData.BdipCloudServerUrl + "/user/getVerifierCode", "");
 
     }
 

@@ -1,5 +1,7 @@
 using RenreVia.BimEngine.Revit.Core.Model;
-using RenreVia.BimEngine.Revit.Utility;
+using ZenlaVia.Core.Log;
+using ZenlaVia.Core.Utils;
+using ZenlaVia.Core.Model;
 using System;
 using System.Collections.Generic;
 

@@ -1,7 +1,9 @@
 using System;
 using System.Collections.Generic;
 using RenreVia.BimEngine.Revit.Core.Model;
-using RenreVia.BimEngine.Revit.Utility;
+using ZenlaVia.Core.Log;
+using ZenlaVia.Core.Utils;
+using ZenlaVia.Core.Model;
 
 namespace RenreVia.BimEngine.Revit.Core.Api
 {

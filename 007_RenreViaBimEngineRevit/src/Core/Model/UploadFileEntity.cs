@@ -1,4 +1,4 @@
-using RenreVia.BimEngine.Revit.Utility;
+using ZenlaVia.Core.Utils;
 using System;
 
 namespace RenreVia.BimEngine.Revit.Core.Model

@@ -1,7 +1,8 @@
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
-using RenreVia.BimEngine.Revit.Utility;
+using ZenlaVia.Core.Log;
+using ZenlaVia.Core.Utils;
 using System.Web;
 using System.Windows.Forms;
 using RenreVia.BimEngine.Revit.Core.Common;

@@ -3,7 +3,8 @@ using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using RenreVia.BimEngine.Revit.UI;
 using RenreVia.BimEngine.Revit.UI.AppForms.LoginForms.Registration;
-using RenreVia.BimEngine.Revit.Utility;
+using ZenlaVia.Core.Log;
+using ZenlaVia.Core.Utils;
 using System.Windows.Forms;
 
 namespace RenreVia.BimEngine.Revit.TransModel.Commands

@@ -1,7 +1,8 @@
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
-using RenreVia.BimEngine.Revit.Utility;
+using ZenlaVia.Core.Log;
+using ZenlaVia.Core.Utils;
 using System.Web;
 using System.Windows.Forms;
 using RenreVia.BimEngine.Revit.Core.Common;
@@ -20,6 +21,7 @@ namespace RenreVia.BimEngine.Revit.TransModel.Commands
         /// </summary>
         Result IExternalCommand.Execute(ExternalCommandData commandData, ref string message, ElementSet elements)
         {
+            BaseCommand.InitLogPath();
             LogService.LogDay("======UpdateCommand打开========");
 
             Result result = Result.Succeeded;
