@@ -160,6 +160,22 @@ namespace RenreVia.BimEngine.Revit.Tests
         }
 
         [Fact]
+        public void Platform_NothingCached_LogsInThroughTheLoginForm()
+        {
+            InstallHelper.RegistrySaveLoginInfo("");
+            var dialogs = p.Click("PlatformCommand", (f, done) =>
+            {
+                var boxes = f.Controls[0].Controls.OfType<TextBox>().ToList();
+                boxes[0].Text = p.Url;
+                boxes[1].Text = "zhang";
+                boxes[2].Text = "pw";
+                f.BeginInvoke(new Action(() => { Find<Button>(f, "登录").PerformClick(); done(); }));
+            });
+            Assert.StartsWith("登录", Assert.Single(dialogs));
+            Assert.Equal(p.Url + "/user/login?identifier=zhang&credential=pw", Assert.Single(p.Opened()));
+        }
+
+        [Fact]
         public void Qq_WithoutQq_ShowsTheMessage()
         {
             p.Login("2");
