@@ -34,7 +34,7 @@ namespace RenreVia.BimEngine.Revit.Tests
             l.Stop();
             Url = "http://127.0.0.1:" + port;
             string data = Directory.CreateDirectory(Path.Combine(Dir, "data")).FullName;
-            File.WriteAllText(Path.Combine(data, "users.json"), "[{id:1,loginid:'zhang',password:'pw',lastname:'张工',telephone:'13800000000',balance:0}]");
+            File.WriteAllText(Path.Combine(data, "users.json"), "[{id:1,loginid:'zhang',password:'pw',lastname:'张工',telephone:'13800000000',bindNumber:1,authorizedTime:'2027-12-31',balance:0}]");
             File.WriteAllText(Path.Combine(data, "projects.json"), "[{id:1,name:'示例项目',users:[1]}]");
             File.WriteAllText(Path.Combine(data, "treemenus.json"), "[{id:3,name:'结构',projectid:1,parentId:0}]");
             File.WriteAllText(Path.Combine(data, "lvms.json"), "[{id:5,name:'主楼',project:'1',treeid:'3',modelVersion:1,url:'m5/a.svf'}]");
@@ -189,12 +189,50 @@ namespace RenreVia.BimEngine.Revit.Tests
         }
 
         [Fact]
-        public void License_ShowsNotActivated()
+        public void License_ShowsNotActivated_AndSendsTheRequest()
         {
             p.Login("2");
-            string dialog = Assert.Single(p.Click("LicenseCommand"));
+            var result = new List<string>();
+            string dialog = Assert.Single(p.Click("LicenseCommand", (f, done) => f.BeginInvoke(new Action(() =>
+            {
+                Find<TextBox>(f).Text = "示例建筑公司";
+                Find<Button>(f, "申请许可证").PerformClick();
+                result.Add(Find<Label>(f, "申请已提交")?.Text);
+                done();
+            }))));
             Assert.StartsWith("证书", dialog);
             Assert.Contains("未激活", dialog);
+            Assert.Equal("申请已提交", result.Single());
+            Assert.Contains("示例建筑公司", File.ReadAllText(Path.Combine(p.Dir, "data", "records.json")));
+        }
+
+        [Fact]
+        public void Registration_BindsThisMachineBySms()
+        {
+            InstallHelper.RegistrySaveLoginInfo("");
+            var result = new List<string>();
+            p.Click("PlatformCommand", (f, done) =>
+            {
+                if (f.Text == "登录")
+                {
+                    f.Controls[0].Controls.OfType<TextBox>().First().Text = p.Url;
+                    f.BeginInvoke(new Action(() => { Find<Button>(f, "短信验证绑定").PerformClick(); done(); }));
+                    return;
+                }
+                f.BeginInvoke(new Action(() =>
+                {
+                    var boxes = f.Controls[0].Controls.OfType<TextBox>().ToList();
+                    boxes[0].Text = "13800000000";
+                    Find<Button>(f, "发送验证码").PerformClick();
+                    var sms = Newtonsoft.Json.Linq.JArray.Parse(File.ReadAllText(Path.Combine(p.Dir, "data", "records.json"))).Last(x => (string)x["kind"] == "sms");
+                    boxes[1].Text = (string)sms["code"];
+                    Find<Button>(f, "绑定本机").PerformClick();
+                    result.Add(f.Controls[0].Controls.OfType<Label>().Last().Text);
+                    done();
+                }));
+            });
+            Assert.Equal("已绑定本机，授权期限：2027-12-31", result.Single());
+            Assert.Empty(p.Opened());
         }
 
         [Fact]

@@ -2,7 +2,6 @@ using RenreVia.BimEngine.Revit.Core.Api;
 using RenreVia.BimEngine.Revit.Core.Common;
 using Obmevan.Libs.License.Types;
 using ResultEntity = ZenlaVia.Core.Model.ResultEntity;
-using ZenlaVia.Core.Utils;
 using System;
 using System.Windows.Forms;
 
@@ -70,7 +69,7 @@ namespace RenreVia.BimEngine.Revit.UI
         private void buttonRequest_Click(object sender, EventArgs e)
         {
             var user = AppData.RenreViaEntityInfo;
-            ResultEntity result = CloudBdipApi.RequestLicense(AppData.BdipCode, user?.id + "", user?.lastname, AppData.ClientNo, StringUtil.GenerateClientNo(),
+            ResultEntity result = CloudBdipApi.RequestLicense(AppData.BdipCode, user?.id + "", user?.lastname, AppData.ClientNo, AppData.ClientNo,
                 textBoxCompany.Text, textBoxName.Text, textBoxPhone.Text, textBoxEmail.Text);
             labelResult.Text = result.ReadIsOk() ? "申请已提交" : "申请失败：" + (result.message ?? result.msg);
         }
