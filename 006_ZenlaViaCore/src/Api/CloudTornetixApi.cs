@@ -18,7 +18,7 @@ namespace ZenlaVia.Core.Api
     /// never returns null: transport or parse failures come back as a ResultEntity marked as a
     /// failed request.
     /// </summary>
-    public class CloudTornetixApi
+    public class CloudBdipApi
     {
         public static VersionEntity GetRenreViaVersion(string r = null)
         {
@@ -31,7 +31,7 @@ namespace ZenlaVia.Core.Api
             }
             Dictionary<string, string> parameters = new Dictionary<string, string>();
             parameters.Add("r", r);
-            parameters.Add("TornetixCode", AppData.TornetixCode);
+            parameters.Add("TornetixCode", AppData.BdipCode);
             parameters.Add("RenreViaVer", AppData.AppVersion);
             parameters.Add("AppVersionId", "" + AppData.AppVersionId);
             string url = ApiDefine.RenreViaUpdateUrl.Url;
@@ -67,7 +67,7 @@ namespace ZenlaVia.Core.Api
             parameters.Add("requesterPhone", requesterPhone);
             parameters.Add("requesterEmail", requesterEmail);
             parameters.Add("licenseType", "" + licenseType);
-            return CallApi(ApiDefine.CloudTornetixRequestLicense.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipRequestLicense.Url, parameters);
         }
 
         public static ResultEntity Login(string loginid, string password, string clientNo, string osystem, string otherinfo, string currentClientVersion)
@@ -80,7 +80,7 @@ namespace ZenlaVia.Core.Api
             parameters.Add("otherinfo", otherinfo);
             parameters.Add("currentClientVersion", currentClientVersion);
             parameters.Add("isDto", "1");
-            return CallApi(ApiDefine.CloudTornetixLogin.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipLogin.Url, parameters);
         }
 
         /// <summary>
@@ -90,7 +90,7 @@ namespace ZenlaVia.Core.Api
         public static ResultEntity CreatebimModelUploadTask(string lvmid, string modelname, string urlOf3D, string urlOf2D, string project, string parentId, string path, Int64 userid, string username, string uploadtype, string clientNo, int filecounttotal, string sourcefile, int uploadModeX)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixCreatebimModelUploadTask.Method);
+            parameters.Add("method", ApiDefine.CloudBdipCreatebimModelUploadTask.Method);
             parameters.Add("nodeName", modelname == null ? "" : modelname);
             parameters.Add("parentId", parentId == null ? "" : parentId);
             parameters.Add("modelName", modelname == null ? "" : modelname);
@@ -105,7 +105,7 @@ namespace ZenlaVia.Core.Api
             parameters.Add("filecounttotal", "" + filecounttotal);
             parameters.Add("sourcefile", sourcefile == null ? "" : sourcefile);
             parameters.Add("uploadMode", "" + uploadModeX);
-            return CallApi(ApiDefine.CloudTornetixCreatebimModelUploadTask.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipCreatebimModelUploadTask.Url, parameters);
         }
 
         /// <summary>
@@ -116,7 +116,7 @@ namespace ZenlaVia.Core.Api
         public static ResultEntity CreateModelUploadTask(string taskid, string modelname, string urlOf3D, string urlOf2D, string project, string parentId, string path, Int64 userid, string username, string uploadtype, string clientNo, int filecounttotal, string sourcefile, int uploadMode)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixCreatebimModelUploadTask.Method);
+            parameters.Add("method", ApiDefine.CloudBdipCreatebimModelUploadTask.Method);
             parameters.Add("taskid", taskid == null ? "" : taskid);
             parameters.Add("nodeName", modelname == null ? "" : modelname);
             parameters.Add("parentId", parentId == null ? "" : parentId);
@@ -132,20 +132,20 @@ namespace ZenlaVia.Core.Api
             parameters.Add("filecounttotal", "" + filecounttotal);
             parameters.Add("sourcefile", sourcefile == null ? "" : sourcefile);
             parameters.Add("uploadMode", "" + uploadMode);
-            string url = ApiDefine.CloudTornetixCreateModelUploadTask.Url;
+            string url = ApiDefine.CloudBdipCreateModelUploadTask.Url;
             return CallApi(url, parameters);
         }
 
-        public static ResultEntity CloudTornetixMutiThreadMerageFileV2(string taskid, string name, string fileType, int total)
+        public static ResultEntity CloudBdipMutiThreadMerageFileV2(string taskid, string name, string fileType, int total)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixMutiThreadMerageFileV2.Method);
+            parameters.Add("method", ApiDefine.CloudBdipMutiThreadMerageFileV2.Method);
             parameters.Add("taskId", taskid == null ? "" : taskid);
             parameters.Add("name", name == null ? "" : name);
             parameters.Add("total", "" + total);
             parameters.Add("fileType", fileType == null ? "" : fileType);
 
-            string url = ApiDefine.CloudTornetixMutiThreadMerageFileV2.Url;
+            string url = ApiDefine.CloudBdipMutiThreadMerageFileV2.Url;
             return CallApi(url, parameters);
         }
 
@@ -158,7 +158,7 @@ namespace ZenlaVia.Core.Api
         {
             ResultEntity ret = new ResultEntity();
             {
-                string url = ApiDefine.CloudTornetixUpoadTaskModelFileV2.Url;
+                string url = ApiDefine.CloudBdipUpoadTaskModelFileV2.Url;
                 string taskid = modelfileInfo.guid;
                 string file = modelfileInfo.ModelCloudTransProcessZipFile;
                 string filename = modelfileInfo.ModelCloudTransProcessZipFileName;
@@ -231,7 +231,7 @@ namespace ZenlaVia.Core.Api
             return ret;
         }
 
-        public static ResultEntity CloudTornetixUpoadTaskModelFileBlock(string uploadServerApiUrl,
+        public static ResultEntity CloudBdipUpoadTaskModelFileBlock(string uploadServerApiUrl,
             string fileDataName, UploadTaskEntity one,
             Int64 userid, string clientNo, string taskid, string basePath)
         {
@@ -246,7 +246,7 @@ namespace ZenlaVia.Core.Api
             }
 
             {
-                string url = ApiDefine.CloudTornetixUpoadTaskModelFileByBlock.Url;
+                string url = ApiDefine.CloudBdipUpoadTaskModelFileByBlock.Url;
 
                 string file = one.ReadZipModelFileFullPath(basePath);
                 string filename = one.ReadZipModelFileName(basePath);
@@ -270,7 +270,7 @@ namespace ZenlaVia.Core.Api
                         // This calls the seven-argument overload that sends one block, not this
                         // method recursively. The uploadServerApiUrl parameter is not used here;
                         // url comes from ApiDefine.
-                        ResultEntity blockRet = CloudTornetixUpoadTaskModelFileBlock(url,
+                        ResultEntity blockRet = CloudBdipUpoadTaskModelFileBlock(url,
                             taskid, fileDataName, filename, file
                             , i, blockSize);
                         if (blockRet != null && blockRet.ReadIsOk())
@@ -300,7 +300,7 @@ namespace ZenlaVia.Core.Api
                 if (one.ReadUploadCompletedExcludeSourceFile())
                 {
                     {
-                        ResultEntity blockRet = CloudTornetixMergeTaskModelFileByBlock(taskid, filename, totalBlock);
+                        ResultEntity blockRet = CloudBdipMergeTaskModelFileByBlock(taskid, filename, totalBlock);
                         if (blockRet.ReadIsOk())
                         {
                             ModelFileUploadService.Instance.OnClickMouseInvoke(
@@ -320,7 +320,7 @@ namespace ZenlaVia.Core.Api
             return ret;
         }
 
-        public static ResultEntity CloudTornetixUpoadTaskModelFileBlock(string uploadServerApiUrl, string taskid, string fileDataName,
+        public static ResultEntity CloudBdipUpoadTaskModelFileBlock(string uploadServerApiUrl, string taskid, string fileDataName,
             string fileName, string fullPath, long fileIndex, long blockSize)
         {
             ResultEntity ret = null;
@@ -363,9 +363,9 @@ namespace ZenlaVia.Core.Api
         /// Sent as multipart form fields with no file part. clientType and fileType are fixed at
         /// "1" and "0".
         /// </summary>
-        public static ResultEntity CloudTornetixMergeTaskModelFileByBlock(string taskId, string originFileName, int total)
+        public static ResultEntity CloudBdipMergeTaskModelFileByBlock(string taskId, string originFileName, int total)
         {
-            string url = ApiDefine.CloudTornetixMergeTaskModelFileByBlock.Url;
+            string url = ApiDefine.CloudBdipMergeTaskModelFileByBlock.Url;
             ResultEntity ret = null;
             try
             {
@@ -398,10 +398,10 @@ namespace ZenlaVia.Core.Api
         public static ResultEntity GetOfflineAllChildTreeNodeByUserId(Int64 userid)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixGetOfflineAllChildTreeNodeByUserId.Method);
+            parameters.Add("method", ApiDefine.CloudBdipGetOfflineAllChildTreeNodeByUserId.Method);
             parameters.Add("userId", "" + userid);
             parameters.Add("enable", "" + 1);
-            return CallApi(ApiDefine.CloudTornetixGetOfflineAllChildTreeNodeByUserId.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipGetOfflineAllChildTreeNodeByUserId.Url, parameters);
         }
 
         /// <summary>
@@ -411,13 +411,13 @@ namespace ZenlaVia.Core.Api
         public static ResultEntity CreateNewTreeNode(string nodeName, int userid, string userName, Int64 parentId = 0, int nodeType = 0)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixCreateNewTreeNode.Method);
+            parameters.Add("method", ApiDefine.CloudBdipCreateNewTreeNode.Method);
             parameters.Add("userId", "" + userid);
             parameters.Add("userName", userName);
             parameters.Add("nodeName", nodeName);
             parameters.Add("parentId", "" + parentId);
             parameters.Add("nodeType", "" + nodeType);
-            return CallApi(ApiDefine.CloudTornetixCreateNewTreeNode.Url, parameters, false);
+            return CallApi(ApiDefine.CloudBdipCreateNewTreeNode.Url, parameters, false);
         }
 
         public static ResultEntity UpdateModelTree(Int64 id, string nodeName)
@@ -425,104 +425,104 @@ namespace ZenlaVia.Core.Api
             Dictionary<string, string> parameters = new Dictionary<string, string>();
             // This reuses the CreateNewTreeNode method name while posting to the UpdateModelTree
             // URL.
-            parameters.Add("method", ApiDefine.CloudTornetixCreateNewTreeNode.Method);
+            parameters.Add("method", ApiDefine.CloudBdipCreateNewTreeNode.Method);
             parameters.Add("id", "" + id);
             parameters.Add("nodeName", nodeName);
-            return CallApi(ApiDefine.CloudTornetixUpdateModelTree.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipUpdateModelTree.Url, parameters);
         }
 
         public static ResultEntity GetAllChildTreeNodeByUserId(Int64 userid)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixGetAllChildTreeNodeByUserId.Method);
+            parameters.Add("method", ApiDefine.CloudBdipGetAllChildTreeNodeByUserId.Method);
             parameters.Add("userId", "" + userid);
             parameters.Add("enable", "" + 1);
-            return CallApi(ApiDefine.CloudTornetixGetAllChildTreeNodeByUserId.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipGetAllChildTreeNodeByUserId.Url, parameters);
         }
 
         public static ResultEntity GetAuthorizedTimeById(Int64 userid)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixGetAuthorizedTimeById.Method);
+            parameters.Add("method", ApiDefine.CloudBdipGetAuthorizedTimeById.Method);
             parameters.Add("userid", "" + userid);
-            return CallApi(ApiDefine.CloudTornetixGetAuthorizedTimeById.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipGetAuthorizedTimeById.Url, parameters);
         }
 
         public static ResultEntity UpdateHardIdById(Int64 userid, string hardId, Int32 bindNumber, string phone)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixUpdateHardIdById.Method);
+            parameters.Add("method", ApiDefine.CloudBdipUpdateHardIdById.Method);
             parameters.Add("userid", "" + userid);
             parameters.Add("hardid", hardId == null ? "" : hardId);
             parameters.Add("bindNumber", "" + bindNumber);
             parameters.Add("telephone", phone == null ? "" : phone);
-            return CallApi(ApiDefine.CloudTornetixUpdateHardIdById.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipUpdateHardIdById.Url, parameters);
         }
 
         public static ResultEntity GetVerifierCode(string verifierCode, string phone, string NettDateTime)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixGetVerifierCode.Method);
+            parameters.Add("method", ApiDefine.CloudBdipGetVerifierCode.Method);
             parameters.Add("verifierCode", verifierCode == null ? "" : verifierCode);
             parameters.Add("telephone", phone == null ? "" : phone);
             parameters.Add("nettDateTime", NettDateTime == null ? "" : NettDateTime);
-            return CallApi(ApiDefine.CloudTornetixGetVerifierCode.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipGetVerifierCode.Url, parameters);
         }
 
         public static ResultEntity SendingSMStoPhone(string telephone, string type)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixSendingSMStoPhone.Method);
+            parameters.Add("method", ApiDefine.CloudBdipSendingSMStoPhone.Method);
             parameters.Add("telephone", telephone == null ? "" : telephone);
             parameters.Add("type", type == null ? "" : type);
-            return CallApi(ApiDefine.CloudTornetixSendingSMStoPhone.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipSendingSMStoPhone.Url, parameters);
         }
 
         public static ResultEntity QueryLvmUploadTask(Int64 userid, string clientNo)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixQuerybimModelUploadTask.Method);
+            parameters.Add("method", ApiDefine.CloudBdipQuerybimModelUploadTask.Method);
             parameters.Add("userid", "" + userid);
             parameters.Add("clientNo", clientNo == null ? "" : clientNo);
-            return CallApi(ApiDefine.CloudTornetixQuerybimModelUploadTask.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipQuerybimModelUploadTask.Url, parameters);
         }
 
         public static ResultEntity GetLvmFilePath(string modelTreeId, string modelVersion)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixGetLvmFilePath.Method);
+            parameters.Add("method", ApiDefine.CloudBdipGetLvmFilePath.Method);
             parameters.Add("treeid", modelTreeId);
             parameters.Add("modelVersion", modelVersion);
-            return CallApi(ApiDefine.CloudTornetixGetLvmFilePath.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipGetLvmFilePath.Url, parameters);
         }
 
         public static ResultEntity GaltaRia_GetClientToken(string clientToken)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixGaltaRia_GetClientToken.Method);
+            parameters.Add("method", ApiDefine.CloudBdipGaltaRia_GetClientToken.Method);
             parameters.Add("clientToken", clientToken);
-            return CallApi(ApiDefine.CloudTornetixGaltaRia_GetClientToken.Url, parameters);
+            return CallApi(ApiDefine.CloudBdipGaltaRia_GetClientToken.Url, parameters);
         }
 
         public static ResultEntity GetModelByTransState(int transState, string refresh = "0")
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixGetModelByTransState.Method);
+            parameters.Add("method", ApiDefine.CloudBdipGetModelByTransState.Method);
             parameters.Add("transState", transState.ToString());
             parameters.Add("refresh", refresh.ToString());
-            string url = ApiDefine.CloudTornetixGetModelByTransState.Url;
+            string url = ApiDefine.CloudBdipGetModelByTransState.Url;
             return CallApi(url, parameters);
         }
 
         public static ResultEntity UpdateTransState(string guid, string code, int transState)
         {
             Dictionary<string, string> parameters = new Dictionary<string, string>();
-            parameters.Add("method", ApiDefine.CloudTornetixUpdateTransState.Method);
+            parameters.Add("method", ApiDefine.CloudBdipUpdateTransState.Method);
 
             parameters.Add("state", transState + "");
             parameters.Add("guid", guid);
             parameters.Add("code", code);
-            string url = ApiDefine.CloudTornetixUpdateTransState.Url;
+            string url = ApiDefine.CloudBdipUpdateTransState.Url;
             return CallApi(url, parameters);
         }
 

@@ -605,7 +605,7 @@ namespace ZenlaVia.Core.Commons
             LocalHttpServerUrlPrex = configurationItemEntity.LocalHttpServerUrlPrex;
             LocalHttpServerPort = configurationItemEntity.LocalHttpServerPort;
 
-            LocalModelFullPath = (LocalModelFullPath.Contains(":") ? LocalModelFullPath : (WpfApplicationHelper.ApplicationPath + "\\" + LocalModelFullPath));
+            LocalModelFullPath = (LocalModelFullPath.Contains(":") || LocalModelFullPath.StartsWith("/") ? LocalModelFullPath : (WpfApplicationHelper.ApplicationPath + "\\" + LocalModelFullPath));
             return true;
         }
 

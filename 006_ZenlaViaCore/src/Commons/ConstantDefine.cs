@@ -690,6 +690,8 @@ namespace ZenlaVia.Core.Commons
             模型合并= 1,
             模型对比 = 2,
             转化DWG = 3,
+            MergeModel = 模型合并,
+            DiffModel = 模型对比,
         }
 
         /// <summary>
@@ -814,7 +816,9 @@ namespace ZenlaVia.Core.Commons
             /// </summary>
             ALL = 0,
             默认值轻量化授权,
-            多模授权
+            多模授权,
+            transDwg = 默认值轻量化授权,
+            MultiModel = 多模授权
         }
 
         #region  界面面板代号
@@ -838,7 +842,19 @@ namespace ZenlaVia.Core.Commons
             模型转换面板,
             多模操作面板,
             DWG面板,
-            拆模面板
+            拆模面板,
+            project = 项目面板,
+            model = 模型面板,
+            config = 配置面板,
+            about = 关于面板,
+            userinfo = 我的面板,
+            modelupload = 模型上传面板,
+            multimodel = 多模操作面板,
+            dwg = DWG面板,
+            extractmodel = 拆模面板,
+            None = -1,
+            state = 拆模面板 + 1,
+            exit = 拆模面板 + 2
         }
         #endregion
 

@@ -164,7 +164,7 @@ namespace ZenlaVia.Core.Service
 
         public bool DownloadUpdateZipFile(string httpUrl, string saveFile)
         {
-            return HttpUtil.DownloadFile(httpUrl, saveFile, isPrintBytes:false);
+            return HttpUtil.DownloadFile(httpUrl, saveFile, needLog:false);
         }
 
         public bool InstallUpdateZipFiles(UpdateListEntity updateListEntity, string bdipCode, int appVer1, int appVer2)
@@ -239,7 +239,7 @@ namespace ZenlaVia.Core.Service
                 //重启
                 WpfApplicationHelper.Step1_Init(null);
 
-                BackgroundTask.Instance.RunTask(isLoadingUpdate:true);
+                BackgroundTask.Instance.RunTask(killPort:true);
 
                 return true;
             }

@@ -12,7 +12,7 @@ namespace ZenlaVia.Core.Service
         public event OnClickMouseDelegate OnClickMouse = null;
         public event OnClickMouseDelegateForLogin OnClickMouseForLogin = null;
 
-        public void OnClickMouseInvoke(string eventCode, object data, object sender, EventArgs e)
+        public void OnClickMouseInvoke(string eventCode, object data = null, object sender = null, EventArgs e = null)
         {
             if (this.OnClickMouse != null)
             {

@@ -410,7 +410,7 @@ namespace ZenlaVia.Core.Service
 
                 var zfpath = targetPath + ".zip";
                 FileAccessHelper.DeleteFile(zfpath);
-                ZipHelper.ZipFileDirectory(targetPath, zfpath);
+                ZipUtil.ZipDirectory(targetPath, zfpath);
                 var localModel = TransModelService.Instance.FetchLocalModelInfo(AppData.LocalModelFullPath, targetPath, zfpath);
 
                 result = ModelTransUploadService.Instance.CreateLvmUploadTask(string.Empty, localModel, Commons.ConstantDefine.ModelUploadType.模型新建, filename, projectid, treeid, lvmid, AppData.MyInfo.id, AppData.MyInfo.lastname, "", "11", 3);

@@ -5,7 +5,7 @@ using System.IO;
 using System.Linq;
 using System.Windows;
 using ZenlaVia.Core.Commons;
-using ZenlaVia.Core.Commons.ConstantDefine;
+using static ZenlaVia.Core.Commons.ConstantDefine;
 using ZenlaVia.Core.Libs.Bim;
 using ZenlaVia.Core.Log;
 using ZenlaVia.Core.Model;
@@ -207,7 +207,7 @@ namespace ZenlaVia.Core.Service
 							var zipPath = targetPath + ".zip";
 							// Any archive already at this path is removed before zipping.
 							FileAccessHelper.DeleteFile(zipPath);
-							ZipHelper.ZipFileDirectory(targetPath, zipPath);
+							ZipUtil.ZipDirectory(targetPath, zipPath);
 
 							// 调用上传服务
 							var localModelInfoEntity = TransModelService.Instance.FetchLocalModelInfo(
@@ -224,7 +224,9 @@ namespace ZenlaVia.Core.Service
 								lvmid,
 								AppData.MyInfo.id,
 								AppData.MyInfo.lastname,
-								string.Empty);
+								string.Empty,
+								"11",
+								(int)UploadMode.拆模构件提取);
 
 							// 回调模型网址
 							if (resultEntity.ReadIsOk())

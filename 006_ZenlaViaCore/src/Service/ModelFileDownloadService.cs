@@ -106,7 +106,7 @@ namespace ZenlaVia.Core.Service
                 while (!downOk && dCnt++ < 4)
                 {
                     //开始下载文件
-                    downOk = HttpDownUtil.DownloadFile(fileHttpUrl, localFileFullPath, false);
+                    downOk = HttpUtil.DownloadFile(fileHttpUrl, localFileFullPath, false);
                 }
             }
 

@@ -1,5 +1,5 @@
 using ZenlaVia.Core.Commons;
-using ZenlaVia.Core.Commons.ConstantDefine;
+using static ZenlaVia.Core.Commons.ConstantDefine;
 using ZenlaVia.Core.Model.Dwg;
 using ZenlaVia.Core.Task;
 using ZenlaVia.Core.Utils;

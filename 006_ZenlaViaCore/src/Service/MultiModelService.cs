@@ -1,4 +1,3 @@
-using Obmevan.ForgeAuthor.AutoPropDB;
 using Obmevan.ForgeAuthor.Svf;
 using Obmevan.ForgeAuthor.Svf.Types;
 using Obmevan.ForgeEngine.Types.Geometry;
@@ -208,7 +207,7 @@ namespace ZenlaVia.Core.Service
                         //压缩模型包
                         string svfZipFileName = svfFullName1 + ".zip";
                         FileAccessHelper.DeleteFile(svfZipFileName);
-                        ZipHelper.ZipFileDirectory(svfFullName1, svfZipFileName);
+                        ZipUtil.ZipDirectory(svfFullName1, svfZipFileName);
 
                         //获取本地模型包信息
                         LocalModelInfoEntity localModelInfo = TransModelService.Instance.FetchLocalModelInfo(AppData.LocalModelFullPath, svfFullName1, svfZipFileName);
@@ -287,7 +286,7 @@ namespace ZenlaVia.Core.Service
         /// </summary>
         public bool OpenUrl(string theLvmidOrTreeid, string projectid)
         {
-            string url = AppData.Get_TornetixServerVerifyLoginUrl(AppData.MyInfo.loginid, AppData.MyInfo.password, AppData.MyInfo.id + "", theLvmidOrTreeid + "", projectid);
+            string url = AppData.Get_BdipServerVerifyLoginUrl(AppData.MyInfo.loginid, AppData.MyInfo.password, AppData.MyInfo.id + "", theLvmidOrTreeid + "", projectid);
             bool ok = BrowserHelper.OpenBrowserUrl(url);
             return ok;
         }
@@ -439,6 +438,7 @@ namespace ZenlaVia.Core.Service
             if (diffBaseModel == null || diffIncrementModel == null || string.IsNullOrEmpty(treeid))
             {
                 retVal.Let102();
+                return retVal;
             }
 
             string projectid = selectedProjectInfo == null ? string.Empty : selectedProjectInfo.id + "";
@@ -605,7 +605,7 @@ namespace ZenlaVia.Core.Service
                             //压缩成zip
                             string diffZipFilePath = diffFilePath2 + ".zip";
                             FileAccessHelper.DeleteFile(diffZipFilePath);
-                            ZipHelper.ZipFileDirectory(diffFilePath1, diffZipFilePath);
+                            ZipUtil.ZipDirectory(diffFilePath1, diffZipFilePath);
 
                             //开始上传模型
                             LocalModelInfoEntity localDiffInfo = TransModelService.Instance.FetchLocalModelInfo(AppData.LocalModelFullPath, diffFilePath1, diffZipFilePath);

@@ -481,7 +481,7 @@ namespace ZenlaVia.Core.Service
                             item.FileDownCount = lvmFilePath.FileDownOkListCount;
                             // Marked complete only when every file is already present; otherwise
                             // it is left as downloading.
-                            item.DownState = item.IsFileDownAll ? Commons.ConstantDefine.DownloadState.下载完成_0 : Commons.ConstantDefine.DownloadState.下载中;
+                            item.DownState = item.IsFileDownAll ? Commons.ConstantDefine.DownloadState.下载成功 : Commons.ConstantDefine.DownloadState.下载中;
                             modelStateList[key] = item;
                             ModelDownStateList = modelStateList; //直接复制字典
                         }

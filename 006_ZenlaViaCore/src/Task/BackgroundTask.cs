@@ -104,7 +104,7 @@ namespace ZenlaVia.Core.Task
 
         public void RunTask()
         {
-            ResultEntity ret = TornetixApi.CheckLocalServerUrl();
+            ResultEntity ret = BdipApi.CheckLocalServerUrl();
             if (!ret.ReadIsOk())
             {
                 RunTask(true);

@@ -94,6 +94,14 @@ namespace ZenlaVia.Core.Utils
         }
 
         /// <summary>
+        /// 代理设置文件
+        /// </summary>
+        public static string GetProxySetConfPath()
+        {
+            return WpfApplicationHelper.GetProxySetConfPath();
+        }
+
+        /// <summary>
         /// 删除注册表
         /// </summary>
         ///  <param name="subKey">假如 要删除HKEY_LOCAL_MACHINE\SYSTEM\ControlSet001\Control\Class\{4d36e967-e325-11ce-bfc1-08002be10318}\0000\DPMatrix

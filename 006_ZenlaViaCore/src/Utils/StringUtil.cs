@@ -476,6 +476,16 @@ namespace ZenlaVia.Core.Utils
             }
             return md5Str.ToString();
         }
+
+        /// <summary>
+        /// EncryptUserIdWithMD5：用户Id的MD5校验串
+        /// </summary>
+        /// <param name="userId"></param>
+        /// <returns></returns>
+        public static string EncryptUserIdWithMD5(string userId)
+        {
+            return EncryptWithMD5(userId);
+        }
         #endregion
         #region other
 

@@ -314,15 +314,16 @@ namespace ZenlaVia.Core.Utils
         /// RunExe
         /// </summary>
         /// <param name="exeRunFile"></param>
-        public static void RunExe(string exeRunFile)
+        public static Process RunExe(string exeRunFile)
         {
             try
             {
-                Process.Start(exeRunFile);
+                return Process.Start(exeRunFile);
             }
             catch (Exception ex)
             {
                 LogService.Log(ex.Message, ex.StackTrace);
+                return null;
             }
         }
 

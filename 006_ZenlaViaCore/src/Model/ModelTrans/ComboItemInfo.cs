@@ -1,4 +1,4 @@
-using ZenlaVia.Core.Commons.ConstantDefine;
+using static ZenlaVia.Core.Commons.ConstantDefine;
 using System;
 
 namespace ZenlaVia.Core.Model.ModelTrans

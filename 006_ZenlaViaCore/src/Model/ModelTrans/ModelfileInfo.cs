@@ -1,5 +1,5 @@
 using ZenlaVia.Core.Commons;
-using ZenlaVia.Core.Commons.ConstantDefine;
+using static ZenlaVia.Core.Commons.ConstantDefine;
 using ZenlaVia.Core.Model.Paths;
 using ZenlaVia.Core.Utils;
 
@@ -297,7 +297,7 @@ namespace ZenlaVia.Core.Model.ModelTrans
                         return $" {ModelTransState.转化中.ToString()} ({fileCount}) ";
                     }
                 }
-                else if (transState == (int)ModelTransState.转化成功)
+                else if (transState == (int)ModelTransState.转换完)
                 {
                     return $" 转换完成 ({fileCount})";
                 }

@@ -228,7 +228,7 @@ namespace ZenlaVia.Core.Service.Trans
             bool DownloadSuccess = modelfileInfo.DownloadSuccess;
             if (!DownloadSuccess)
             {
-                HttpDownUtil.DownloadFile(modelfileInfo.DownHttpUrl, modelfileInfo.ModelSourceFile,false);//下载到转换库
+                HttpUtil.DownloadFile(modelfileInfo.DownHttpUrl, modelfileInfo.ModelSourceFile,false);//下载到转换库
                 DownloadSuccess = modelfileInfo.DownloadSuccess;//重置判断
             }
             // Runs whether or not a download happened here.

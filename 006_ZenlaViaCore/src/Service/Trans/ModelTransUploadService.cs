@@ -152,7 +152,7 @@ namespace ZenlaVia.Core.Service.Trans
                 {
                     // A model already marked as zipped is not zipped again. The flag is re-read
                     // after zipping so the upload below sees the result.
-                    ZipHelper.ZipFileDirectory(modelfileInfo.ModelCloudTransProcessPath, modelfileInfo.ModelCloudTransProcessZipFile);
+                    ZipUtil.ZipDirectory(modelfileInfo.ModelCloudTransProcessPath, modelfileInfo.ModelCloudTransProcessZipFile);
                     ProcessZipFileSuccess = modelfileInfo.ProcessZipFileSuccess;
                 }
                 

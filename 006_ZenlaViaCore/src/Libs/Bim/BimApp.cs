@@ -1,0 +1,29 @@
+using Obmevan.Libs.License;
+using Obmevan.Libs.License.Types;
+
+namespace ZenlaVia.Core.Libs.Bim
+{
+    /// <summary>
+    /// 模型引擎（合并、对比、提取）的授权
+    /// </summary>
+    public class BimApp
+    {
+        public const string ProductName = "RenreVia.Bim";
+
+        /// <summary>
+        /// 引擎工作期间持有的授权会话
+        /// </summary>
+        public static LicenseSession CreateSession()
+        {
+            return LicenseManager.CreateSession(ProductName);
+        }
+
+        /// <summary>
+        /// 本机的授权信息；refresh 重新读取，owner 为提示的父窗口（未用）
+        /// </summary>
+        public static LicenseInfo GetLicenseInfo(bool refresh = false, object owner = null)
+        {
+            return LicenseManager.GetLicenseInfo(ProductName, refresh);
+        }
+    }
+}
