@@ -37,8 +37,19 @@ namespace ZenlaVia.Core.Utils
         /// </summary>
         public static string GetMacAddress()
         {
-            ManagementClass mc = new ManagementClass("Win32_NetworkAdapterConfiguration");
-            ManagementObjectCollection moc = mc.GetInstances();
+            ManagementObjectCollection moc;
+            try
+            {
+                ManagementClass mc = new ManagementClass("Win32_NetworkAdapterConfiguration");
+                moc = mc.GetInstances();
+            }
+            catch (NotImplementedException)
+            {
+                // No WMI here (Mono): the physical addresses of the adapters that are up.
+                return string.Concat(NetworkInterface.GetAllNetworkInterfaces()
+                    .Where(n => n.OperationalStatus == OperationalStatus.Up && n.NetworkInterfaceType != NetworkInterfaceType.Loopback)
+                    .Select(n => n.GetPhysicalAddress().ToString()));
+            }
             string MACAddress = string.Empty;
             foreach (ManagementObject mo in moc)
             {
