@@ -1,7 +1,7 @@
-using BdipLoaderCore.Commons;
-using RenreViaLoader.Core.Commons;
-using RenreViaLoader.Core.Log;
-using RenreViaLoader.Core.Model;
+using ZenlaVia.Core.Commons;
+using ZenlaVia.Core.Utils;
+using ZenlaVia.Core.Log;
+using ZenlaVia.Core.Model;
 using Microsoft.Win32;
 using System;
 using System.Collections.Generic;

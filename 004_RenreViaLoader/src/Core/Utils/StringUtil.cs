@@ -1,7 +1,7 @@
-using BdipLoaderCore.Commons;
+using ZenlaVia.Core.Commons;
 using RenreViaLoader.Core.Commons;
-using RenreViaLoader.Core.Model;
-using Common;
+using ZenlaVia.Core.Model;
+using ZenlaVia.Core.Utils;
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -1,9 +1,10 @@
 using RenreViaLoader.Core.Commons;
-using RenreViaLoader.Core.Log;
+using ZenlaVia.Core.Log;
 using RenreViaLoader.Core.Model;
 using RenreViaLoader.Core.Service;
 using RenreViaLoader.Core.Task;
-using RenreViaLoader.Core.Utils;
+using ZenlaVia.Core.Utils;
+using ZenlaVia.Core.Service;
 using Newtonsoft.Json;
 using System;
 using System.ComponentModel;
@@ -312,7 +313,7 @@ namespace RenreViaLoader.UC.Panel
             // checkRefresh. ExitApplication stops it.
             InstallCheckTask.Instance.StartTask();
             // The folder box is pre-filled with the default path. The install worker reads this
-            // box rather than AppData.installPath.
+            // box and records it in AppData.installPath.
             textSelectInstallPath.Text = WpfApplicationHelper.SystemInstallPath_ProgramFilesX86_RenreVia;
             gridStepA.Visibility = Visibility.Visible;
             gridStepB.Visibility = Visibility.Collapsed;
@@ -473,7 +474,7 @@ namespace RenreViaLoader.UC.Panel
             System.Windows.Application.Current.Dispatcher.Invoke(new Action(delegate
             {
                 targetAppPath = textSelectInstallPath.Text;
-                
+                AppData.installPath = targetAppPath;
             }));
             InstallProcessService.Instance.InstallProcessStart(
                 sourcePath, targetAppPath
@@ -579,7 +580,7 @@ namespace RenreViaLoader.UC.Panel
                         Process.Start(AppPath_Exe);
                         string startPath = "";
 
-                        // With no folder chosen in the dialog, the Fonts folder is taken from the
+                        // With no install path recorded, the Fonts folder is taken from the
                         // default install path.
                         if (AppData.installPath == "" || AppData.installPath == null)
                         {

@@ -1,0 +1,8 @@
+using System.Windows.Controls;
+
+namespace RenreViaLoader.UC.Panel
+{
+    public class BaseUserControl : UserControl
+    {
+    }
+}
