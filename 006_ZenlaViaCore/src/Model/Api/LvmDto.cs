@@ -8,6 +8,7 @@ namespace ZenlaVia.Core.Model.Api
         public long id { get; set; }
         public long modelVersion { get; set; }
         public string url { get; set; }
+        public string name { get; set; }
 
         /// <summary>
         /// 模型与版本的键，如 "12_3"

@@ -12,7 +12,7 @@ namespace ZenlaVia.Core.Model.Api
 
         public LvmDto ToLvmDto()
         {
-            return new LvmDto { id = id, modelVersion = modelVersion, url = url };
+            return new LvmDto { id = id, modelVersion = modelVersion, url = url, name = nodeName };
         }
     }
 }
