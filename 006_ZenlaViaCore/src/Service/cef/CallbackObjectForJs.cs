@@ -7,6 +7,7 @@ namespace ZenlaVia.Core.Service.cef
     /// <summary>
     /// JS可以调用这个类中的所有公开的方法
     /// </summary>
+    [System.Runtime.InteropServices.ComVisible(true)]
     public class CallbackObjectForJs
     {
 

@@ -341,9 +341,8 @@ namespace RenreVia.UI.UC.Bar
             {
                 this.menuHeader.Header = "cn";
             }
-            serverListBox.Background = null;
-            minImageBox.Background = null;
-            closeImageBox.Background = null;
+            serverListImage.Source = ResourceDefine.图标_向下箭头_服务器列表;
+            changePanel(ConstantDefine.PanelCode.model);
         }
 
         /// <summary>

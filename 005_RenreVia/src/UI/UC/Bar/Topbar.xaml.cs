@@ -1,11 +1,8 @@
 using RenreVia.Common;
-using RenreVia.Dao;
-using RenreVia.EventManager;
-using RenreVia.UI.Submit;
 using RenreVia.UI.UC.Button;
 using RenreVia.UI.Win;
-using ZenlaVia.Common;
 using ZenlaVia.Core.Commons;
+using ZenlaVia.Core.Log;
 using ZenlaVia.Core.Model;
 using ZenlaVia.Core.Model.Notice;
 using ZenlaVia.Core.Service;
@@ -120,7 +117,6 @@ namespace RenreVia.UI.UC.Bar {
 			// Runs on every tick, so the login cache is written again within a second after the
 			// file is emptied or removed.
 			RunTask();
-			Thread.Sleep(500);
 		}
 
 		/// <summary>

@@ -1,5 +1,4 @@
 using ZenlaVia.Core.Commons;
-using ZenlaVia.Core.GeneralClass;
 using ZenlaVia.Core.Service;
 using ZenlaVia.Core.Utils;
 using System;

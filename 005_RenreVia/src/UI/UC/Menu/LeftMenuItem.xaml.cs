@@ -98,7 +98,7 @@ namespace RenreVia.UI.UC.Menu
                 {
                     labelName.Foreground = ResourceDefine.菜单文字_默认_灰色;
                 }
-                ChangeMenuImage(this.imageCode, selected, hover);
+                ChangeMenuImage(this.imageCode, value, hover);
                 base.Selected = value;
             }
         }

@@ -1,5 +1,6 @@
 using RenreVia.Properties;
 using ZenlaVia.Core.Commons;
+using ZenlaVia.Core.Log;
 using ZenlaVia.Core.Model.Conf;
 using ZenlaVia.Core.Model.Dwg;
 using ZenlaVia.Core.Service;
@@ -291,13 +292,13 @@ namespace RenreVia.UI.UC.Panel
         }
 
         /// <summary>
-        /// Each call adds another folder-open handler, so call it once per control. The clean
-        /// parameter is not read.
+        /// The clean parameter is not read.
         /// </summary>
         public void BindData(bool clean = false)
         {
             LoadDataContext();
             // 本地文件链接事件绑定
+            localModelPath.MouseLeftButtonDown -= LocalModelPath_MouseLeftButtonDown;
             localModelPath.MouseLeftButtonDown += LocalModelPath_MouseLeftButtonDown;
 
             AboutUs_Loaded();

@@ -16,7 +16,6 @@ namespace RenreVia.UI.UC.Panel
 
         /// <summary>
         /// Binds the same connection fields as the About panel, without the app name or version.
-        /// Each call adds another folder-open handler, so call it once.
         /// </summary>
         public void BindData(bool clean = false)
         {
@@ -30,6 +29,7 @@ namespace RenreVia.UI.UC.Panel
             };
 
             // 本地文件链接事件绑定
+            localModelPath.MouseLeftButtonDown -= LocalModelPath_MouseLeftButtonDown;
             localModelPath.MouseLeftButtonDown += LocalModelPath_MouseLeftButtonDown;
         }
 

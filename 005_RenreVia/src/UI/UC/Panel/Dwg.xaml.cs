@@ -8,6 +8,7 @@ using ZenlaVia.Core.Log;
 using ZenlaVia.Core.Model;
 using ZenlaVia.Core.Model.Dwg;
 using ZenlaVia.Core.Model.ModelTrans.Dwg;
+using FeatureType = Obmevan.ForgeEngine.Common.Formats.Svf.Dwg.FeatureType;
 using ZenlaVia.Core.Model.ModelTree;
 using ZenlaVia.Core.Model.Upload;
 using ZenlaVia.Core.Model.Vto;
@@ -705,7 +706,7 @@ namespace RenreVia.UI.UC.Panel
             //判断开源授权时间
             JArray jsonRemindSevenDay = new JArray();
             string dateTimeStr = AppData.GetNetDateTime();
-            string dateTimeStrNow = Convert.ToDateTime(dateTimeStr).ToString("yyyy-MM-dd");
+            string dateTimeStrNow = (string.IsNullOrEmpty(dateTimeStr) ? DateTime.Now : Convert.ToDateTime(dateTimeStr)).ToString("yyyy-MM-dd");
             //获取当前时间与C:\isRemindSevenDay\isRemindSevenDay.cache文件  保存时间，判断是否要弹窗
             string pathsIsRemindSevenDay = @"C:\isRemindSevenDay";//保存目录
             if (!Directory.Exists(pathsIsRemindSevenDay))
@@ -1581,7 +1582,7 @@ namespace RenreVia.UI.UC.Panel
             JArray jsonRemindSevenDay = new JArray();
             JArray jsonRemindSevenDayCheck = new JArray();
             string dateTimeStr = AppData.GetNetDateTime();
-            string dateTimeStrNowCheck = Convert.ToDateTime(dateTimeStr).ToString("yyyy-MM-dd");
+            string dateTimeStrNowCheck = (string.IsNullOrEmpty(dateTimeStr) ? DateTime.Now : Convert.ToDateTime(dateTimeStr)).ToString("yyyy-MM-dd");
             //获取当前时间与C:\isRemindSevenDay\isRemindSevenDay.cache文件  保存时间，判断是否要弹窗
             string pathsIsRemindSevenDay = @"C:\isRemindSevenDay";//保存目录
             if (!Directory.Exists(pathsIsRemindSevenDay))

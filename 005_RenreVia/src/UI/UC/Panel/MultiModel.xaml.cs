@@ -7,6 +7,7 @@ using ZenlaVia.Core.Api;
 using ZenlaVia.Core.Utils;
 using ZenlaVia.Core.Model;
 using ZenlaVia.Core.Commons;
+using ZenlaVia.Core.Log;
 using ZenlaVia.Core.Model.Upload;
 using System.ComponentModel;
 using System.Windows.Controls;

@@ -1,10 +1,7 @@
 using ZenlaVia.Core.Api;
-using ZenlaVia.Core.Base;
 using ZenlaVia.Core.Commons;
-using ZenlaVia.Core.Handle.Wnd;
 using ZenlaVia.Core.Model;
 using ZenlaVia.Core.Utils;
-using ZenlaVia.Core.Utils.ExtensionMethod;
 using System.Windows;
 using System.Windows.Controls;
 using static RenreVia.UI.UC.BaseUserControl;

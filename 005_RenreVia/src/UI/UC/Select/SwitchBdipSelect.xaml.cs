@@ -1,4 +1,3 @@
-using RenreVia.Module.Bdip;
 using System.Windows;
 using System.Windows.Controls;
 
