@@ -16,9 +16,9 @@ namespace ZenlaVia.Core.Commons
         {
             get
             {
-                // Fixed absolute address that does not depend on any AppData setting, so the
-                // update list can be fetched before a server is configured.
-                return new ApiUrlMethod("http://static.cloud.example/renrevia/versions.json", "");
+                // The app setting RenreViaUpdateUrl, else the fixed address; neither depends on
+                // AppData, so the update list can be fetched before a server is configured.
+                return new ApiUrlMethod(System.Configuration.ConfigurationManager.AppSettings["RenreViaUpdateUrl"] ?? "http://static.cloud.example/renrevia/versions.json", "");
             }
         }
         public static ApiUrlMethod LocalServerUrlFlag

@@ -103,7 +103,7 @@ namespace ZenlaVia.Core.Commons
             get
             {
                 if (string.IsNullOrEmpty(bdipConfigServerUrl))
-                    bdipConfigServerUrl = "http://cloud.modelhub.example/renrevia/";
+                    bdipConfigServerUrl = ConfigurationManager.AppSettings["BdipConfigServerUrl"] ?? "http://cloud.modelhub.example/renrevia/";
                 return bdipConfigServerUrl;
             }
             set
@@ -623,7 +623,7 @@ namespace ZenlaVia.Core.Commons
             string strDateTime = string.Empty;
             try
             {
-                wr = WebRequest.Create("http://203.0.113.10");
+                wr = WebRequest.Create(ConfigurationManager.AppSettings["NetDateTimeUrl"] ?? "http://203.0.113.10");
                 wr.Timeout = 3000;
                 wr.Credentials = CredentialCache.DefaultCredentials;
                 ws = wr.GetResponse();

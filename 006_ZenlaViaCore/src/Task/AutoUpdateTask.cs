@@ -37,6 +37,9 @@ namespace ZenlaVia.Core.Task
 
         public void StartTask()
         {
+            StopTask();
+
+            InitBackgroundTask();
         }
 
         /// <summary>

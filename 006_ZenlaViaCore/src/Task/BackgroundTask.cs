@@ -129,6 +129,7 @@ namespace ZenlaVia.Core.Task
             {
                 updateNginxPort(firstAvailablePort);
                 AppData.serverPort = firstAvailablePort.ToString();
+                AppData.LocalServerPort = firstAvailablePort;
             }
 
 

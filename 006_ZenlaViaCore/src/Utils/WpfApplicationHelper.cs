@@ -2,6 +2,7 @@ using ZenlaVia.Core.Commons;
 using ZenlaVia.Core.Log;
 using ZenlaVia.Core.Model.Conf;
 using ZenlaVia.Core.Service;
+using ZenlaVia.Core.Service.Trans;
 using System;
 using System.IO;
 using System.Linq;
@@ -176,6 +177,9 @@ namespace ZenlaVia.Core.Utils
                 ConfigurationItemEntity item = ConfigurationService.Instance.LoadConfigurationItem(bdipCode) ?? index.Items[bdipCode];
                 AppData.InitByConfigurationItem(item);
             }
+
+            // 云转换的转换程序（Revit/Navisworks命令行）
+            AppData.ModelTransEntityData = ModelTransService.Instance.BuildModeTransEntity(SystemUtil.GetForgeEngineRvtCLIPath(), SystemUtil.GetForgeEngineNwCLIPath(), null, null);
 
             if (string.IsNullOrEmpty(AppData.ClientNo))
             {

@@ -58,7 +58,7 @@ namespace ZenlaVia.Core.Task.Trans
 
         public void ToggleTask()
         {
-            if (ModelTransService.Instance.Running)
+            if (DownLoadTransSourceFileService.Instance.Running)
             {
                 StopTask();
             }
