@@ -158,6 +158,8 @@ namespace ZenlaVia.Core.Service
                             var respMsg = new RespEntity<string>(bdipCode);
                             toJson = JsonHelper.ConvertToJson(respMsg);
                         }
+                        // 启动参数只处理一次，之后本地桥（LocalHttpServerTask）可以启动
+                        Running = false;
                     }
                 });
                 localThread.Start();

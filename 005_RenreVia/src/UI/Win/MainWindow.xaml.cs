@@ -92,12 +92,13 @@ namespace RenreVia.UI.Win
         }
 
         /// <summary>
-        /// 登录后启动的后台任务
+        /// 登录后启动的后台任务（本地桥登录前已在运行；由协议参数启动时到此才启动）
         /// </summary>
         private void StartTasks()
         {
             BackgroundTask.Instance.StartTask();
-            LocalHttpServerTask.Instance.StartTask();
+            if (!LocalHttpServerService.Instance.Running)
+                LocalHttpServerTask.Instance.StartTask();
             UploadTask.Instance.StartTask();
             DownloadTask.Instance.StartTask();
             UpdateTask.Instance.StartTask();
@@ -105,6 +106,9 @@ namespace RenreVia.UI.Win
             TongjiTask.Instance.StartTask();
         }
 
+        /// <summary>
+        /// 注销、退出时停止后台任务（本地桥在注销后继续运行）
+        /// </summary>
         public void StopTasks()
         {
             TongjiTask.Instance.StopTask();
@@ -112,7 +116,6 @@ namespace RenreVia.UI.Win
             UpdateTask.Instance.StopTask();
             DownloadTask.Instance.StopTask();
             UploadTask.Instance.StopTask();
-            LocalHttpServerTask.Instance.StopTask();
             BackgroundTask.Instance.StopTask();
         }
 
@@ -127,6 +130,7 @@ namespace RenreVia.UI.Win
                 case "left_mouse_click_close":
                     if (AppData.MyInfo != null)
                         StopTasks();
+                    LocalHttpServerTask.Instance.StopTask();
                     WindowCacheHelper.CloseAllWindow();
                     break;
                 case "left_mouse_click_select_server":

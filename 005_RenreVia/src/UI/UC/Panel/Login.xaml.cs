@@ -140,7 +140,7 @@ namespace RenreVia.UI.UC.Panel
                 return false;
             }
             AppData.RememberMe = checkRememberMe.IsChecked == true;
-            string version = Properties.Settings.Default.AppVersion;
+            string version = AppData.AppVersion;
             ResultEntity result = AppData.IsApiKind2Cloud
                 ? CloudBdipApi.Login(loginid, password, AppData.ClientNo, Environment.OSVersion.ToString(), Environment.MachineName, version)
                 : BdipApi.Login(loginid, password, AppData.ClientNo, Environment.OSVersion.ToString(), Environment.MachineName, version);
