@@ -29,6 +29,8 @@ namespace RenreVia.UI.Win
             login.OnClickMouse += Login_OnClickMouse;
             topbar.OnClickMouse += Topbar_OnClickMouse;
             leftMenu.OnClickMouse += LeftMenu_OnClickMouse;
+            // 我的模型中的“项目列表”按钮
+            rightMainPanel.panelModel.OnClickMouse += LeftMenu_OnClickMouse;
 
             LocalHttpServerService.Instance.OnClickMouse += LocalHttpServer_OnClickMouse;
             LocalHttpServerService.Instance.OnClickMouseForLogin += LocalHttpServer_OnClickMouseForLogin;
@@ -188,6 +190,19 @@ namespace RenreVia.UI.Win
         }
 
         #endregion
+
+        /// <summary>
+        /// 消息面板（点击桌面提示时）
+        /// </summary>
+        public void ShowMessages()
+        {
+            PopupWindow();
+            if (AppData.MyInfo != null)
+            {
+                rightMainPanel.KeyCode = ConstantDefine.菜单_menu_消息;
+                rightMainPanel.BindData(ConstantDefine.菜单_menu_消息);
+            }
+        }
 
         #region 服务事件（后台线程，转到界面线程）
 

@@ -3,6 +3,7 @@ using System.Windows;
 using System.Windows.Input;
 using System.Windows.Threading;
 using RenreVia.Common;
+using RenreVia.Utils;
 using ZenlaVia.Core.Model.Notice;
 
 namespace RenreVia.UI.Win
@@ -21,6 +22,11 @@ namespace RenreVia.UI.Win
             hideTimer.Tick += (sender, e) => Close();
             Loaded += (sender, e) => Place();
             Closed += NotificationWindow_Closed;
+            textContent.MouseLeftButtonDown += (sender, e) =>
+            {
+                if (WindowCacheHelper.MainWindowInstance != null)
+                    WindowCacheHelper.MainWindowInstance.ShowMessages();
+            };
         }
 
         public string Taskid { get; set; }
