@@ -678,7 +678,7 @@ namespace ZenlaVia.Core.Commons
                         string hardid = user.hardId;
                         int number = user.bindNumber;
                         string oldTime = user.authorizedTime;
-                        string nowTime = Convert.ToDateTime(StrDateTime).ToString("yyyy-MM-dd");
+                        string nowTime = (string.IsNullOrEmpty(StrDateTime) ? DateTime.Now : Convert.ToDateTime(StrDateTime)).ToString("yyyy-MM-dd");
                         string ClientNo2 = ClientNo;
 
 

@@ -28,6 +28,8 @@ namespace RenreVia.UI.Win
             closeMinMaxBar.OnClickMouse += CloseMinMaxBar_OnClickMouse;
             login.OnClickMouse += Login_OnClickMouse;
             topbar.OnClickMouse += Topbar_OnClickMouse;
+            // Topbar 在加载时启动状态灯的计时器；登录前不需要（登录缓存也在登录后才写）
+            topbar.Loaded += (sender, e) => { if (AppData.MyInfo == null) topbar.StopTimer(); };
             leftMenu.OnClickMouse += LeftMenu_OnClickMouse;
             // 我的模型中的“项目列表”按钮
             rightMainPanel.panelModel.OnClickMouse += LeftMenu_OnClickMouse;
