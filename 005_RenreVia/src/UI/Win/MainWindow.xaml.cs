@@ -55,6 +55,8 @@ namespace RenreVia.UI.Win
             mainGrid.Visibility = Visibility.Collapsed;
             login.Visibility = Visibility.Visible;
             closeMinMaxBar.Status = ConstantDefine.最小化关闭条目_status_登录前;
+            if (WindowHelper.IsFullscreen(this))
+                WindowHelper.ExitFullscreen(this);
             Width = ConstantDefine.窗体_小_宽度;
             Height = ConstantDefine.窗体_小_高度;
             login.BindData();
