@@ -325,7 +325,8 @@ namespace ZenlaVia.Core.Utils
         /// <returns></returns>
         public static string DealFilePath2(string path)
         {
-            return path?.Replace("/", "\\");
+            // The platform's separator: backslashes on Windows, slashes where "\\" is no separator (Mono on Linux).
+            return System.IO.Path.DirectorySeparatorChar == '\\' ? path?.Replace("/", "\\") : path?.Replace("\\", "/");
         }
 
         /// <summary>

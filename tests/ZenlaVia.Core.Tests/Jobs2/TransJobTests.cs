@@ -1,0 +1,78 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Security.Cryptography;
+using System.Threading;
+using Newtonsoft.Json.Linq;
+using Xunit;
+using ZenlaVia.Core.Commons;
+using ZenlaVia.Core.Service.Trans;
+using ZenlaVia.Core.Task.Trans;
+using ZenlaVia.Core.Tests.Jobs;
+using ZenlaVia.Core.Utils;
+
+namespace ZenlaVia.Core.Tests.Jobs2
+{
+    [Collection("Jobs")]
+    public class TransJobTests
+    {
+        readonly JobsFixture server;
+        public TransJobTests(JobsFixture server) { this.server = server; }
+
+        [Fact]
+        public void A_waiting_source_model_is_downloaded_converted_zipped_uploaded_and_marked_converted()
+        {
+            string models = server.Start("2");
+            AppData.ClientNo = "worker-1";
+            InstallConverter(AppData.ModelTransEntityData.CommandRevitPath);
+            var source = new byte[100000];
+            new Random(7).NextBytes(source);
+            server.Put("files/trans/house.rvt", "");
+            File.WriteAllBytes(Path.Combine(server.Data, "files", "trans", "house.rvt"), source);
+            server.Put("trans.json", new[] { new { id = 1, projectId = 1, modelName = "house", userid = 1, physicalAddress = "house.rvt", guid = "g1", dirId = 0, transState = 0 } });
+
+            DownLoadTransSourceFileTask.Instance.StartTask();
+            ModelTransTask.Instance.StartTask();
+            ModelTransUploadTask.Instance.StartTask();
+            try
+            {
+                for (int i = 0; i < 600 && State() != 2; i++) Thread.Sleep(100);
+            }
+            finally
+            {
+                ModelTransUploadTask.Instance.StopTask();
+                ModelTransTask.Instance.StopTask();
+                DownLoadTransSourceFileTask.Instance.ToggleTask(); // its own service runs: the toggle stops it
+            }
+
+            Assert.Equal(2, State());
+            Assert.False(DownLoadTransSourceFileService.Instance.Running);
+            string trans = Path.Combine(models, "P2", "cloudtrans");
+            Assert.Equal(source, File.ReadAllBytes(Path.Combine(trans, "down", "house.rvt")));
+            string svf = File.ReadAllText(Path.Combine(trans, "process", "house", "3d.svf"));
+            using (var md5 = MD5.Create())
+                Assert.Contains(BitConverter.ToString(md5.ComputeHash(source)).Replace("-", "").ToLowerInvariant(), svf);
+            var task = (JObject)JArray.Parse(File.ReadAllText(Path.Combine(server.Data, "tasks.json"))).Single(t => (string)t["taskid"] == "g1");
+            Assert.True((bool)task["merged"]);
+            Assert.EndsWith("house.rvt", (string)task["sourcefile"]);
+            string merged = Directory.GetFiles(Path.Combine(server.Data, "files", "models"), "g1.zip", SearchOption.AllDirectories).Single();
+            Assert.Equal(File.ReadAllBytes(Path.Combine(trans, "process", "house.zip")), File.ReadAllBytes(merged));
+        }
+
+        int State() => (int)JArray.Parse(File.ReadAllText(Path.Combine(server.Data, "trans.json")))[0]["transState"];
+
+        /// <summary>The installer's part: the converter (stubs/ForgeEngineRvtCLI) where the start-up looks for it.</summary>
+        static void InstallConverter(string path)
+        {
+            for (var d = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); d != null; d = d.Parent)
+            {
+                var bin = new DirectoryInfo(Path.Combine(d.FullName, "stubs", "ForgeEngineRvtCLI", "bin"));
+                if (!bin.Exists) continue;
+                Directory.CreateDirectory(Path.GetDirectoryName(path));
+                File.Copy(bin.GetFiles("ForgeEngineRvtCLI.exe", SearchOption.AllDirectories).OrderByDescending(f => f.LastWriteTime).First().FullName, path, true);
+                return;
+            }
+            throw new FileNotFoundException("stubs/ForgeEngineRvtCLI is not built");
+        }
+    }
+}
