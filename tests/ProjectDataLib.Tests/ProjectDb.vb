@@ -1,0 +1,90 @@
+Imports System.Data.SQLite
+Imports System.IO
+Imports NPOI.HSSF.UserModel
+Imports Xunit
+
+''' <summary>
+''' Builds the sample project database in a temporary folder, and reads back what an export wrote.
+''' </summary>
+Public Class ProjectDb
+    Implements IDisposable
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "pdl-" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly DbPath As String = Path.Combine(Folder, "tj.db")
+
+    Public Sub New(ParamArray extraSql As String())
+        Directory.CreateDirectory(Folder)
+        Dim script As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample-project.sql"))
+        Execute(DbPath, script & String.Join(";", extraSql))
+    End Sub
+
+    Public Shared Sub Execute(dbFile As String, sql As String)
+        Using conn As New SQLiteConnection("Data Source=" & dbFile)
+            conn.Open()
+            Using cmd As New SQLiteCommand(sql, conn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Shared Function Rows(dbFile As String, sql As String) As List(Of Object())
+        Dim result As New List(Of Object())
+        Using conn As New SQLiteConnection("Data Source=" & dbFile)
+            conn.Open()
+            Using cmd As New SQLiteCommand(sql, conn)
+                Using reader = cmd.ExecuteReader()
+                    Do While reader.Read()
+                        Dim values(reader.FieldCount - 1) As Object
+                        reader.GetValues(values)
+                        result.Add(values)
+                    Loop
+                End Using
+            End Using
+        End Using
+        Return result
+    End Function
+
+    Public Shared Function ReadBook(file As String) As HSSFWorkbook
+        Using stream As New FileStream(file, FileMode.Open, FileAccess.Read)
+            Return New HSSFWorkbook(stream)
+        End Using
+    End Function
+
+    Public Shared Function Cell(book As HSSFWorkbook, sheet As String, row As Integer, col As Integer) As String
+        Return book.GetSheet(sheet).GetRow(row).GetCell(col).ToString()
+    End Function
+
+    Public Shared Function SheetNames(book As HSSFWorkbook) As String()
+        Return Enumerable.Range(0, book.NumberOfSheets).Select(Function(i) book.GetSheetName(i)).ToArray()
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SQLiteConnection.ClearAllPools()
+        Try
+            Directory.Delete(Folder, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' A test that needs System.Data.SQLite; skipped, with the reason, where its native
+''' SQLite.Interop.dll can't load (the package ships none for Linux arm64).
+''' </summary>
+Public Class SQLiteFactAttribute
+    Inherits FactAttribute
+    Private Shared ReadOnly reason As String = ProbeSQLite()
+    Public Sub New()
+        If reason IsNot Nothing Then Skip = reason
+    End Sub
+    Private Shared Function ProbeSQLite() As String
+        Try
+            Using conn As New SQLiteConnection("Data Source=:memory:")
+                conn.Open()
+            End Using
+            Return Nothing
+        Catch ex As Exception
+            Return "System.Data.SQLite 1.0.111 can't load its native SQLite.Interop.dll on " &
+                Runtime.InteropServices.RuntimeInformation.OSArchitecture.ToString() & ": " & ex.Message
+        End Try
+    End Function
+End Class
