@@ -158,7 +158,7 @@ namespace BdipServer
                     return Ok(new JArray(UserProjects().Select(p => new JObject { ["id"] = p["id"], ["name"] = p["name"] })));
                 case "getLmvByUserId":
                     var lvms = Load("lvms.json");
-                    return Ok(new JArray(UserProjects().Select(p => new JObject { ["id"] = p["id"], ["name"] = p["name"],
+                    return Ok(new JArray(UserProjects().Select(p => new JObject { ["prj"] = new JObject { ["id"] = p["id"], ["name"] = p["name"] },
                         ["lvmList"] = new JArray(lvms.Where(l => (string)l["project"] == (string)p["id"])) })));
                 case "getLvmFilePath": return FilePath(ById(Load("lvms.json"), Q("lmvid")), "url", "tdurl");
                 case "getUserProjectModelTree": return Ok(Menus(Load("treemenus.json"), Load("lvms.json"), Q("projectid"), 0));

@@ -685,7 +685,7 @@ namespace ZenlaVia.Core.Commons
                         byte[] Base64 = null;
                         if (InstallService.Instance.IsBase64(ClientNo2, out Base64))
                         {
-                            string key = "RSA_PRIVATE_KEY_XML_PLACEHOLDER";
+                            string key = ConfigurationManager.AppSettings["RsaPrivateKeyXml"];
                             ClientNo2 = ProjecModelService.Instance.RSADecrypt(key, ClientNo2);
                         }
                         ClientNo = ClientNo2;

@@ -184,7 +184,7 @@ namespace ZenlaVia.Core.Service
 
                         if (HttpListenerCurrent != null && HttpListenerCurrent.IsListening)
                         {
-                            HttpListenerContext httpListenerContext;
+                            HttpListenerContext httpListenerContext = null;
                             try
                             {
                                 httpListenerContext = HttpListenerCurrent.GetContext();
@@ -215,13 +215,13 @@ namespace ZenlaVia.Core.Service
                                 string userid = httpListenerContext.Request.QueryString["userid"];
 
                                 string localClientPlatform = AppData.BdipCode.ToString();
-                                string currentUserId = AppData.MyInfo.id.ToString();
+                                string currentUserId = AppData.MyInfo == null ? string.Empty : AppData.MyInfo.id.ToString();
 
                                 #region 适配协同传递的特殊模型名称和路径地址
                                 string strWholeUrl = httpListenerContext.Request.RawUrl;
                                 if (strWholeUrl != null && strWholeUrl.Contains("modelName"))
                                 {
-                                    var arrayPara = strWholeUrl.Split('&');
+                                    var arrayPara = strWholeUrl.Split('&', '?');
                                     if (arrayPara != null && arrayPara.Length > 0)
                                     {
                                         foreach (var item in arrayPara)
@@ -400,7 +400,6 @@ namespace ZenlaVia.Core.Service
                                 Console.Write(e.Message);
                                 try
                                 {
-                                    httpListenerContext = HttpListenerCurrent.GetContext();
                                     //返回数据格式(超时或者空数据)
                                     if (httpListenerContext.Request != null && httpListenerContext.Request.UrlReferrer != null)
                                     {

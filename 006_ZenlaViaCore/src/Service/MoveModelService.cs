@@ -120,6 +120,12 @@ namespace ZenlaVia.Core.Service
 						"move_model_finish",
 						data);
 				}
+				else
+				{
+					EventBusService.Instance.OnClickMouseInvoke(
+						"move_model_fail",
+						data);
+				}
 			}
 		}
 

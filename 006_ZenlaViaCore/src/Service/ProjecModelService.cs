@@ -67,7 +67,7 @@ namespace ZenlaVia.Core.Service
             // only persist once the dictionary is assigned back through the setter.
             get
             {
-                string jmPublicKey = "RSA_PRIVATE_KEY_XML_PLACEHOLDER";
+                string jmPublicKey = System.Configuration.ConfigurationManager.AppSettings["RsaPrivateKeyXml"];
                 string path = CurrentUserDownStateFilePath;
                 // A null read becomes empty input, so no block is decrypted. A null deserialized
                 // result also becomes an empty dictionary.
@@ -78,7 +78,7 @@ namespace ZenlaVia.Core.Service
             }
             set
             {
-                string publickeyJmPath = "RSA_PUBLIC_KEY_XML_PLACEHOLDER";
+                string publickeyJmPath = System.Configuration.ConfigurationManager.AppSettings["RsaPublicKeyXml"];
 
                 // A null value is stored as an empty string, which encrypts to no blocks and so
                 // produces empty ciphertext.
@@ -100,7 +100,7 @@ namespace ZenlaVia.Core.Service
             get
             {
 
-                string publickeyJmPath = "RSA_PRIVATE_KEY_XML_PLACEHOLDER";
+                string publickeyJmPath = System.Configuration.ConfigurationManager.AppSettings["RsaPrivateKeyXml"];
                 string path = CurrentUserDownStateFilePath;
                 string content = FileAccessHelper.ReaderTxtFile(path);
                 content = RSADecrypt(publickeyJmPath, content);
@@ -109,7 +109,7 @@ namespace ZenlaVia.Core.Service
             }
             set
             {
-                string publickeyJmPath = "RSA_PUBLIC_KEY_XML_PLACEHOLDER";
+                string publickeyJmPath = System.Configuration.ConfigurationManager.AppSettings["RsaPublicKeyXml"];
 
                 string content = value == null ? string.Empty : JsonHelper.ConvertToJson(value);
                 string path = CurrentUserDownStateFilePath;

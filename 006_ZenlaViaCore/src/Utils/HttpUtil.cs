@@ -175,7 +175,11 @@ namespace ZenlaVia.Core.Utils
             {
                 if (fs != null)
                     fs.Close();
-                bRet = false;
+                // 416: the range starts at the end, the file was already whole
+                WebResponse errorResponse = (ex as WebException)?.Response;
+                bRet = (errorResponse as HttpWebResponse)?.StatusCode == HttpStatusCode.RequestedRangeNotSatisfiable;
+                if (errorResponse != null)
+                    errorResponse.Close();
                 if (needLog)
                     LogService.Log(downloadUrl+ex.Message, ex.StackTrace);
             }
@@ -335,6 +339,7 @@ namespace ZenlaVia.Core.Utils
             }
             StreamReader readStream = new StreamReader(response.GetResponseStream(), System.Text.Encoding.GetEncoding(encoding));
             string retString = readStream.ReadToEnd();
+            readStream.Close();
 
             return retString;
         }
