@@ -6,26 +6,25 @@ Imports ProjectDataLib
 ''' <summary>
 ''' Does a caller's part: exports the project database(s) given on the command line to
 ''' workbooks and to a SQLite file, then prints what came back.
-''' Usage: ProjectDataLibExample project.db [install.db] [--dialog]
+''' Usage: ProjectDataLibExample project.db [install.db] | --dialog [project.db [install.db]]
 ''' </summary>
 Module Program
     <STAThread>
     Function Main(args As String()) As Integer
         Dim paths = args.Where(Function(a) Not a.StartsWith("--")).ToArray()
+        If args.Contains("--dialog") Then
+            ' The dialogs ask for the project (when none is given) and for the workbook.
+            Dim dialogOutput As New DataOutput(If(paths.Length > 0, Path.GetFullPath(paths(0)), ""), If(paths.Length > 1, Path.GetFullPath(paths(1)), ""))
+            dialogOutput.ExportSLMX()
+            Return 0
+        End If
         If paths.Length = 0 Then
-            Console.WriteLine("usage: ProjectDataLibExample project.db [install.db] [--dialog]")
+            Console.WriteLine("usage: ProjectDataLibExample project.db [install.db] | --dialog [project.db [install.db]]")
             Return 2
         End If
         Dim tjgj As String = Path.GetFullPath(paths(0))
         Dim az As String = If(paths.Length > 1, Path.GetFullPath(paths(1)), "")
         Dim baseName As String = Path.Combine(Path.GetDirectoryName(tjgj), Path.GetFileNameWithoutExtension(tjgj))
-
-        If args.Contains("--dialog") Then
-            ' The dialogs ask for the project (when none is given) and for the workbook.
-            Dim dialogOutput As New DataOutput(If(paths.Length > 0, tjgj, ""), az)
-            dialogOutput.ExportSLMX()
-            Return 0
-        End If
 
         Dim full As String = baseName & ".xls"
         Console.WriteLine("ExportSLMX " & full & ": " & New DataOutput(tjgj, az).ExportSLMX(full))
