@@ -17,7 +17,7 @@ namespace ZenlaVia.Core.Tests.Jobs2
     public class TransJobTests
     {
         readonly JobsFixture server;
-        public TransJobTests(JobsFixture server) { this.server = server; }
+        public TransJobTests(JobsFixture server) { MonoConfig.Keep(); this.server = server; }
 
         [Fact]
         public void A_waiting_source_model_is_downloaded_converted_zipped_uploaded_and_marked_converted()
