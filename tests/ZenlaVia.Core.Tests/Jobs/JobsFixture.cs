@@ -29,6 +29,7 @@ namespace ZenlaVia.Core.Tests.Jobs
 
         public JobsFixture()
         {
+            Jobs2.MonoConfig.Keep();
             Data = TempDir("bdip");
             var probe = new TcpListener(IPAddress.Loopback, 0);
             probe.Start();
