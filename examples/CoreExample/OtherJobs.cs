@@ -71,13 +71,15 @@ namespace CoreExample
 
             if (AppData.IsApiKind2Cloud)
             {
-                // 4. entitlement check
-                try
+                // 4. entitlement check, before and after this computer is bound to the account (as the registration form binds it)
+                AppData.selectAllById();
+                Print("entitlement", "client " + AppData.ClientNo + ": isTransformationModel " + AppData.isTransformationModel);
+                if (AppData.isTransformationModel != "true")
                 {
+                    Print("entitlement", "bind: " + CloudBdipApi.UpdateHardIdById(AppData.MyInfo.id, AppData.ClientNo, 1, "").code);
                     AppData.selectAllById();
                     Print("entitlement", "client " + AppData.ClientNo + ": isTransformationModel " + AppData.isTransformationModel);
                 }
-                catch (Exception e) { Print("entitlement", e.GetType().Name + ": " + e.Message); }
 
                 // 5. cloud conversion worker: the installer's part is the converter where the start-up looks for it
                 string cli = AppData.ModelTransEntityData.CommandRevitPath;

@@ -45,10 +45,10 @@ namespace ZenlaVia.Core.Utils
             }
             catch (NotImplementedException)
             {
-                // No WMI here (Mono): the physical addresses of the adapters that are up.
+                // No WMI here (Mono): the physical addresses of the adapters that are up, in WMI's MACAddress form.
                 return string.Concat(NetworkInterface.GetAllNetworkInterfaces()
                     .Where(n => n.OperationalStatus == OperationalStatus.Up && n.NetworkInterfaceType != NetworkInterfaceType.Loopback)
-                    .Select(n => n.GetPhysicalAddress().ToString()));
+                    .Select(n => string.Join(":", n.GetPhysicalAddress().GetAddressBytes().Select(b => b.ToString("X2")))));
             }
             string MACAddress = string.Empty;
             foreach (ManagementObject mo in moc)
