@@ -100,7 +100,7 @@ namespace CoreExample
                 DownLoadTransSourceFileTask.Instance.ToggleTask();
                 foreach (var m in done)
                     Print("cloud conversion", m.guid + " " + m.physicalAddress + ": downloaded " + m.DownloadSuccess + ", converted " + m.ModelTransSuccess
-                        + " (" + string.Join(", ", Directory.GetFiles(m.ModelCloudTransProcessPath).Select(Path.GetFileName)) + "), zip " + m.ProcessZipFileSize + " bytes, state " + m.transState);
+                        + " (" + string.Join(", ", FileAccessHelper.FindAllSubFile(m.ModelCloudTransProcessPath).Select(f => f.Name)) + "), zip " + m.ProcessZipFileSize + " bytes, state " + m.transState);
                 Print("cloud conversion", "download stage running after its toggle: " + ZenlaVia.Core.Service.Trans.DownLoadTransSourceFileService.Instance.Running);
             }
 
