@@ -58,7 +58,7 @@ namespace ZenlaVia.Core.Tests
                 Allowupgrade = true
             };
 
-            Assert.Equal(@"ForgeEngineRvtCLI.exe   --input C:\m\a.rvt  --output C:\out\a  --visualstyle Realistic  --levelofdetail 2 --features ExcludeLines,GenerateModelsDb --allowupgrade ",
+            Assert.Equal(@"ForgeEngineRvtCLI.exe   --input C:\m\a.rvt  --output C:\out\a  --visualstyle Realistic  --levelofdetail 2 --features ExcludeLines,GenerateModelsDb --allowupgrade ".Replace('\\', System.IO.Path.DirectorySeparatorChar),
                 entity.ToCommand(true));
             entity.InputFilePath = "a.ifc";
             Assert.Null(entity.ToCommand(true));
