@@ -9,6 +9,7 @@ using ZenlaVia.Core.Model.Upload;
 using ZenlaVia.Core.Model.Version;
 using ZenlaVia.Core.Service;
 using ZenlaVia.Core.Task;
+using ZenlaVia.Core.Task.Trans;
 using ZenlaVia.Core.Utils;
 
 namespace RenreVia.UI.Win
@@ -110,6 +111,13 @@ namespace RenreVia.UI.Win
             UpdateTask.Instance.StartTask();
             AutoUpdateTask.Instance.StartTask();
             TongjiTask.Instance.StartTask();
+            if (AppData.IsApiKind2Cloud)
+            {
+                // 云端转换：下载源模型、转换、上传
+                DownLoadTransSourceFileTask.Instance.StartTask();
+                ModelTransTask.Instance.StartTask();
+                ModelTransUploadTask.Instance.StartTask();
+            }
         }
 
         /// <summary>
@@ -117,6 +125,9 @@ namespace RenreVia.UI.Win
         /// </summary>
         public void StopTasks()
         {
+            ModelTransUploadTask.Instance.StopTask();
+            ModelTransTask.Instance.StopTask();
+            DownLoadTransSourceFileTask.Instance.StopTask();
             TongjiTask.Instance.StopTask();
             AutoUpdateTask.Instance.StopTask();
             UpdateTask.Instance.StopTask();
