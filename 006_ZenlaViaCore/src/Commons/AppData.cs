@@ -678,7 +678,8 @@ namespace ZenlaVia.Core.Commons
                         string hardid = user.hardId;
                         int number = user.bindNumber;
                         string oldTime = user.authorizedTime;
-                        string nowTime = (string.IsNullOrEmpty(StrDateTime) ? DateTime.Now : Convert.ToDateTime(StrDateTime)).ToString("yyyy-MM-dd");
+                        if (string.IsNullOrEmpty(StrDateTime)) { isTransformationModel = "false"; return; } //取不到网络时间：不可用
+                        string nowTime = Convert.ToDateTime(StrDateTime).ToString("yyyy-MM-dd");
                         string ClientNo2 = ClientNo;
 
 
