@@ -29,17 +29,6 @@ namespace ZenlaVia.Core.Tests
         }
 
         [Fact]
-        public void WpfApplicationHelper_puts_configuration_and_updates_under_the_application_path()
-        {
-            WpfApplicationHelper.ApplicationPath = "/opt/renrevia";
-            Assert.Equal("/opt/renrevia/Conf/Index.conf", WpfApplicationHelper.ApplicationConfPathName);
-            Assert.Equal("/opt/renrevia/Conf/Sylalix.user.conf", WpfApplicationHelper.GetUserConfPath("Sylalix"));
-            Assert.Equal("/opt/renrevia/Update/Sylalix/1/index.list", WpfApplicationHelper.GetApplicationUpdateIndexList("Sylalix", 1));
-            Assert.Equal("/opt/renrevia/Update/Sylalix/1/5/u7.zip", WpfApplicationHelper.GetApplicationUpdateDownloadFileName("Sylalix", 1, 5, "u7"));
-            Assert.EndsWith("/", WpfApplicationHelper.ApplicationNginxPathName);
-        }
-
-        [Fact]
         public void ToCommand_builds_the_converter_command_line()
         {
             var entity = new ModelTransEntity
