@@ -3,7 +3,6 @@ using RenreVia.BimEngine.Navisworks.Core.Api;
 using RenreVia.BimEngine.Navisworks.Core.Common;
 using RenreVia.BimEngine.Navisworks.Core.Model;
 using RenreVia.BimEngine.Navisworks.Utility;
-using System;
 using System.IO;
 
 namespace RenreVia.BimEngine.Navisworks.TransModel
@@ -31,22 +30,12 @@ namespace RenreVia.BimEngine.Navisworks.TransModel
             }
         }
 
+        /// <summary>
+        /// 是否为 Base64 文本（与桌面端检查客户端编号的同一检查）
+        /// </summary>
         public bool IsBase64(string value, out byte[] bytes)
         {
-            bytes = null;
-            if (string.IsNullOrEmpty(value))
-            {
-                return false;
-            }
-            try
-            {
-                bytes = Convert.FromBase64String(value);
-                return true;
-            }
-            catch (FormatException)
-            {
-                return false;
-            }
+            return ZenlaVia.Core.Service.InstallService.Instance.IsBase64(value, out bytes);
         }
 
         /// <summary>
