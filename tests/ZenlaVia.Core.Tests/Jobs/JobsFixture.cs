@@ -18,7 +18,8 @@ namespace ZenlaVia.Core.Tests.Jobs
     public class JobsCollection : ICollectionFixture<JobsFixture> { }
 
     /// <summary>
-    /// Runs stubs/BdipServer (built beside this repository) on a free 127.0.0.1 port with a temp data folder.
+    /// Runs stubs/BdipServer (built beside this repository) on 127.0.0.1:47613 with a temp data folder: the port
+    /// the test App.config's settings point the version file and the date probe at (Mono reads app settings once).
     /// Start(apiKind) points the core at it the way CoreExample does: the platform configuration comes from
     /// the server into a temp configuration folder, Step1_Init reads it into AppData.
     /// </summary>
@@ -31,12 +32,9 @@ namespace ZenlaVia.Core.Tests.Jobs
         {
             Jobs2.MonoConfig.Keep();
             Data = TempDir("bdip");
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            int port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
+            const int port = 47613;
             Url = "http://127.0.0.1:" + port + "/";
-            string exe = FindServerExe();
+            string exe = FindStubExe("BdipServer");
             bool win = Environment.OSVersion.Platform == PlatformID.Win32NT;
             server = Process.Start(new ProcessStartInfo(win ? exe : "mono", (win ? "" : "\"" + exe + "\" ") + port + " \"" + Data + "\" --seed-user alice:secret")
             { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true });
@@ -51,15 +49,16 @@ namespace ZenlaVia.Core.Tests.Jobs
             }
         }
 
-        static string FindServerExe()
+        /// <summary>The newest build of stubs/name (name.exe), found from the test's folder up.</summary>
+        public static string FindStubExe(string name)
         {
             for (var d = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); d != null; d = d.Parent)
             {
-                var bin = new DirectoryInfo(Path.Combine(d.FullName, "stubs", "BdipServer", "bin"));
+                var bin = new DirectoryInfo(Path.Combine(d.FullName, "stubs", name, "bin"));
                 if (bin.Exists)
-                    return bin.GetFiles("BdipServer.exe", SearchOption.AllDirectories).OrderByDescending(f => f.LastWriteTime).First().FullName;
+                    return bin.GetFiles(name + ".exe", SearchOption.AllDirectories).OrderByDescending(f => f.LastWriteTime).First().FullName;
             }
-            throw new FileNotFoundException("stubs/BdipServer is not built");
+            throw new FileNotFoundException("stubs/" + name + " is not built");
         }
 
         public static string TempDir(string name)

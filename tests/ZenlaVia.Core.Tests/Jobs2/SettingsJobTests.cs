@@ -1,10 +1,7 @@
 using System;
 using System.Collections.Generic;
-using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Threading;
 using Newtonsoft.Json.Linq;
 using Xunit;
 using ZenlaVia.Core.Commons;
@@ -15,50 +12,17 @@ using ZenlaVia.Core.Tests.Jobs;
 
 namespace ZenlaVia.Core.Tests.Jobs2
 {
-    /// <summary>
-    /// stubs/BdipServer on 127.0.0.1:47613, where the test App.config's settings point the version file and the date probe
-    /// (Mono reads app settings once, so they can't follow the Jobs server's free port).
-    /// </summary>
-    public sealed class SettingsServer : IDisposable
-    {
-        public readonly string Data = JobsFixture.TempDir("bdip47613");
-        readonly Process server;
-
-        public SettingsServer()
-        {
-            string exe = null;
-            for (var d = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); d != null && exe == null; d = d.Parent)
-                if (Directory.Exists(Path.Combine(d.FullName, "stubs", "BdipServer", "bin")))
-                    exe = Directory.GetFiles(Path.Combine(d.FullName, "stubs", "BdipServer", "bin"), "BdipServer.exe", SearchOption.AllDirectories).OrderByDescending(File.GetLastWriteTime).First();
-            server = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" 47613 \"" + Data + "\"") { UseShellExecute = false, RedirectStandardOutput = true });
-            server.OutputDataReceived += (s, e) => { };
-            server.BeginOutputReadLine();
-            for (int i = 0; ; i++)
-            {
-                try { using (var wc = new WebClient()) wc.DownloadString("http://127.0.0.1:47613/"); break; }
-                catch (WebException) when (i < 100) { Thread.Sleep(100); }
-            }
-        }
-
-        public void Dispose()
-        {
-            try { server.Kill(); server.WaitForExit(5000); } catch (InvalidOperationException) { }
-            try { Directory.Delete(Data, true); } catch (IOException) { }
-        }
-    }
-
     [Collection("Jobs")]
-    public class SettingsJobTests : IClassFixture<SettingsServer>
+    public class SettingsJobTests
     {
         readonly JobsFixture server;
-        readonly SettingsServer settings;
-        public SettingsJobTests(JobsFixture server, SettingsServer settings) { MonoConfig.Keep(); this.server = server; this.settings = settings; }
+        public SettingsJobTests(JobsFixture server) { this.server = server; }
 
         [Fact]
         public void The_version_check_reports_a_newer_version_from_the_version_file_of_the_setting()
         {
             server.Start("1");
-            File.WriteAllText(Path.Combine(settings.Data, "version.json"), "{\"currentVersion\": {\"version\": \"2.1\", \"number\": 21}, \"historyVersions\": []}");
+            File.WriteAllText(Path.Combine(server.Data, "version.json"), "{\"currentVersion\": {\"version\": \"2.1\", \"number\": 21}, \"historyVersions\": []}");
             var seen = new List<VersionEntity>();
             AutoUpdateService.OnClickMouseDelegate listen = (code, data, sender, e) => { if (code == "update_new_version") seen.Add((VersionEntity)data); };
             AutoUpdateService.Instance.OnClickMouse += listen;

@@ -17,7 +17,7 @@ namespace ZenlaVia.Core.Tests.Jobs2
     public class TransJobTests
     {
         readonly JobsFixture server;
-        public TransJobTests(JobsFixture server) { MonoConfig.Keep(); this.server = server; }
+        public TransJobTests(JobsFixture server) { this.server = server; }
 
         [Fact]
         public void A_waiting_source_model_is_downloaded_converted_zipped_uploaded_and_marked_converted()
@@ -64,15 +64,8 @@ namespace ZenlaVia.Core.Tests.Jobs2
         /// <summary>The installer's part: the converter (stubs/ForgeEngineRvtCLI) where the start-up looks for it.</summary>
         static void InstallConverter(string path)
         {
-            for (var d = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); d != null; d = d.Parent)
-            {
-                var bin = new DirectoryInfo(Path.Combine(d.FullName, "stubs", "ForgeEngineRvtCLI", "bin"));
-                if (!bin.Exists) continue;
-                Directory.CreateDirectory(Path.GetDirectoryName(path));
-                File.Copy(bin.GetFiles("ForgeEngineRvtCLI.exe", SearchOption.AllDirectories).OrderByDescending(f => f.LastWriteTime).First().FullName, path, true);
-                return;
-            }
-            throw new FileNotFoundException("stubs/ForgeEngineRvtCLI is not built");
+            Directory.CreateDirectory(Path.GetDirectoryName(path));
+            File.Copy(JobsFixture.FindStubExe("ForgeEngineRvtCLI"), path, true);
         }
     }
 }

@@ -13,7 +13,7 @@ namespace ZenlaVia.Core.Tests.Jobs2
     public class UpdateJobTests
     {
         readonly JobsFixture server;
-        public UpdateJobTests(JobsFixture server) { MonoConfig.Keep(); this.server = server; }
+        public UpdateJobTests(JobsFixture server) { this.server = server; }
 
         [Fact]
         public void Newer_configuration_updates_are_downloaded_and_unzipped_into_the_program_folder()
