@@ -33,19 +33,6 @@ namespace Autodesk.Navisworks.Api
         }
 
         public DocumentModels Models { get; }
-
-        /// <summary>
-        /// File name the document was saved under (empty while unsaved).
-        /// </summary>
-        public string FileName { get; set; }
-
-        /// <summary>
-        /// True while no model is loaded.
-        /// </summary>
-        public bool IsClear
-        {
-            get { return Models.Count == 0; }
-        }
     }
 
     /// <summary>
@@ -79,11 +66,6 @@ namespace Autodesk.Navisworks.Api
         public void Add(Model model)
         {
             models.Add(model);
-        }
-
-        public void Clear()
-        {
-            models.Clear();
         }
 
         public IEnumerator<Model> GetEnumerator()
