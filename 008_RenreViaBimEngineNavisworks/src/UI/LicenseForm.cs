@@ -27,11 +27,6 @@ namespace RenreVia.BimEngine.Navisworks.UI
             AcceptButton = buttonOk;
         }
 
-        public string InfoText
-        {
-            get { return labelInfo.Text; }
-        }
-
         /// <summary>
         /// 显示本机的授权状态
         /// </summary>
