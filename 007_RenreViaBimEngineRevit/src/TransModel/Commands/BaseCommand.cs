@@ -57,7 +57,6 @@ namespace RenreVia.BimEngine.Revit.TransModel.Commands
             UIDocument = commandData.Application.ActiveUIDocument;
             View = UIDocument?.ActiveView;
             ElementIds = UIDocument?.Selection?.GetElementIds() ?? new List<ElementId>();
-            AppConfigInfo = new AppConfig();
         }
 
         /// <summary>
