@@ -85,10 +85,6 @@ namespace RenreVia.BimEngine.Revit.TransModel.Commands
             RenreViaEntity bdip = AppConfigInfo.Bdip;
             if (bdip == null || string.IsNullOrEmpty(bdip.loginid))
             {
-                if (!isFromRibbonPanel)
-                {
-                    return false;
-                }
                 using (LoginForm loginForm = new LoginForm())
                 {
                     loginForm.ShowDialog();
