@@ -17,6 +17,7 @@ using ZenlaVia.Core.Service;
 using ZenlaVia.Core.Task;
 using ZenlaVia.Core.Task.Trans;
 using ZenlaVia.Core.Utils;
+using static CoreExample.Program;
 
 namespace CoreExample
 {
@@ -117,7 +118,5 @@ namespace CoreExample
             try { using (var wc = new WebClient()) return wc.DownloadData(url).Length + " bytes"; }
             catch (WebException e) { return e.Message; }
         }
-
-        static void Print(string what, string text) => Console.WriteLine("[" + what + "] " + text);
     }
 }
