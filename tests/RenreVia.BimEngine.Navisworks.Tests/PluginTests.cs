@@ -166,15 +166,6 @@ namespace RenreVia.BimEngine.Navisworks.Tests
             }
         }
 
-        [Fact]
-        public void Start_OpensTheDialogWithTheCachedUser()
-        {
-            string user = null, title = null;
-            var dialogs = p.Run("2", f => { user = C<Label>(f, "labelUserInfo").Text; title = f.Text; }, model);
-            Assert.Equal("李工", user);
-            Assert.Equal("BDIP模型轻量化", title);
-            Assert.Empty(dialogs);
-        }
 
         [Fact]
         public void Start_RefusesWithoutLoginOrOpenModel()
@@ -188,10 +179,19 @@ namespace RenreVia.BimEngine.Navisworks.Tests
         }
 
         [Fact]
-        public void Cloud_ShowsTheUsersModelTree()
+        public void Start_OpensTheDialogWithTheCachedUserAndTheirCloudModelTree()
         {
+            string user = null, title = null;
             List<string> nodes = null;
-            p.Run("2", f => nodes = Nodes(C<TreeView>(f, "treeViewTreeMenu").Nodes).ToList(), model);
+            var dialogs = p.Run("2", f =>
+            {
+                user = C<Label>(f, "labelUserInfo").Text;
+                title = f.Text;
+                nodes = Nodes(C<TreeView>(f, "treeViewTreeMenu").Nodes).ToList();
+            }, model);
+            Assert.Equal("李工", user);
+            Assert.Equal("BDIP模型轻量化", title);
+            Assert.Empty(dialogs);
             Assert.Equal(new[] { "[Site]", "  Tower" }, nodes);
         }
 
