@@ -28,16 +28,11 @@ namespace RenreVia.BimEngine.Navisworks.Helpers
             form.Controls.Add(new Label { Text = message, Location = new Point(12, 12), Size = new Size(396, 20) });
             progressBar = new ProgressBar { Minimum = 0, Maximum = max, Location = new Point(12, 38), Size = new Size(396, 22) };
             form.Controls.Add(progressBar);
-            Button cancel = new Button { Text = MultiLanguageText("取消", "Cancel"), Location = new Point(333, 72), Size = new Size(75, 26) };
+            Button cancel = new Button { Text = Languages.Strings.ButtonCancel, Location = new Point(333, 72), Size = new Size(75, 26) };
             cancel.Click += (s, e) => { cancellation.Cancel(); cancel.Enabled = false; };
             form.Controls.Add(cancel);
             form.Show(owner);
             Application.DoEvents();
-        }
-
-        private static string MultiLanguageText(string chinese, string english)
-        {
-            return Languages.MultiLanguage.GetDefaultLanguage() == "English" ? english : chinese;
         }
 
         public CancellationToken GetCancellationToken()

@@ -37,5 +37,6 @@ namespace RenreVia.BimEngine.Navisworks.Helpers.Languages
         public static string MessageUploadBdipFail => Text("创建上传任务失败，是否重试？", "Failed to create the upload task. Retry?");
         public static string LabelHideExportOptions => Text("隐藏转换参数设置", "Hide conversion parameter settings");
         public static string LabelChangeExportOptions => Text("更改转换参数设置", "Change conversion parameter settings");
+        public static string ButtonCancel => Text("取消", "Cancel");
     }
 }
