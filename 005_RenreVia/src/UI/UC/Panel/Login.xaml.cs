@@ -73,18 +73,17 @@ namespace RenreVia.UI.UC.Panel
         /// <summary>
         /// 切换平台：读取该平台的配置明细（本地没有则从服务器取）放入 AppData
         /// </summary>
-        public bool SelectServer(ConfigurationItemEntity item)
+        public void SelectServer(ConfigurationItemEntity item)
         {
             if (item == null)
-                return false;
+                return;
             ConfigurationItemEntity detail = ConfigurationService.Instance.LoadConfigurationItem(item.BdipCode, true) ?? item;
-            bool ok = AppData.InitByConfigurationItem(detail);
+            AppData.InitByConfigurationItem(detail);
             foreach (ServerItem serverItem in serverList.Children)
             {
                 serverItem.Selected = serverItem.BdipCode == AppData.BdipCode;
             }
             ShowServer();
-            return ok;
         }
 
         /// <summary>
@@ -124,7 +123,7 @@ namespace RenreVia.UI.UC.Panel
         /// <summary>
         /// 登录：按接口类型调用云平台或 BDIP 服务器，用户信息放入 AppData.MyInfo，保存账号和插件使用的登录缓存
         /// </summary>
-        public bool DoLogin(string loginid, string password)
+        public void DoLogin(string loginid, string password)
         {
             bool isEn = App.Language.Equals("en-US");
             inputLoginid.HasError(string.IsNullOrEmpty(loginid));
@@ -132,12 +131,12 @@ namespace RenreVia.UI.UC.Panel
             if (string.IsNullOrEmpty(AppData.BdipCode))
             {
                 textError.Text = isEn ? "Please select a platform" : "请先选择平台";
-                return false;
+                return;
             }
             if (string.IsNullOrEmpty(loginid) || string.IsNullOrEmpty(password))
             {
                 textError.Text = isEn ? "Please enter the account and password" : "请输入账号和密码";
-                return false;
+                return;
             }
             AppData.RememberMe = checkRememberMe.IsChecked == true;
             string version = AppData.AppVersion;
@@ -150,7 +149,7 @@ namespace RenreVia.UI.UC.Panel
                 string message = result == null ? null : (result.message ?? result.msg);
                 textError.Text = (isEn ? "Login failed" : "登录失败") + (string.IsNullOrEmpty(message) ? "" : ": " + message);
                 inputPassword.HasError(true);
-                return false;
+                return;
             }
             user.loginid = loginid;
             user.password = password;
@@ -182,7 +181,6 @@ namespace RenreVia.UI.UC.Panel
 
             textError.Text = string.Empty;
             OnClickMouseInvoke("login_success", user, this, null);
-            return true;
         }
     }
 }
