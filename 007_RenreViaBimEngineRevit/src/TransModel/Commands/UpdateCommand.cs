@@ -21,6 +21,7 @@ namespace RenreVia.BimEngine.Revit.TransModel.Commands
         /// </summary>
         Result IExternalCommand.Execute(ExternalCommandData commandData, ref string message, ElementSet elements)
         {
+            BaseCommand.InitLogPath();
             LogService.LogDay("======UpdateCommand打开========");
 
             Result result = Result.Succeeded;
