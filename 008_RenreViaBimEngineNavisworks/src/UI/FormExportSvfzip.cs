@@ -1166,7 +1166,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
             // extension, e.g. "C:\Models\Tower.A.nwd" gives "Tower.A".
             FormHelper.modelName = pathEntity.GetNWModelFirstOralFileName();
             String ModelNames = Path.GetFileName(FormHelper.modelName);
-            FormHelper.modelName = ModelNames.Remove(ModelNames.LastIndexOf("."));
+            FormHelper.modelName = Path.GetFileNameWithoutExtension(ModelNames);
 
             FormRename formRename = new FormRename();//创建要跳入的页面
             FormBeCareful FormBeCarefulf = new FormBeCareful();
