@@ -128,7 +128,9 @@ namespace RenreVia.BimEngine.Navisworks.Core.Common
                 user.TryGetValue("authorizedTime", out string oldTime);
                 // 本机的客户端编号须在绑定的硬件编号中
                 bool bound = !string.IsNullOrEmpty(hardid) && hardid != "0" && hardid.Split(',').Contains(AppHelper.ClientNo);
-                if (string.IsNullOrEmpty(oldTime) || oldTime == "0" || DateTime.Now.Date > Convert.ToDateTime(oldTime))
+                // 网络时间（取不到即不可用），与桌面端一致
+                string nowTime = ZenlaVia.Core.Commons.AppData.GetNetDateTime();
+                if (string.IsNullOrEmpty(nowTime) || string.IsNullOrEmpty(oldTime) || oldTime == "0" || Convert.ToDateTime(nowTime).Date > Convert.ToDateTime(oldTime))
                 {
                     //到期
                     isTransformationModel = "false";
