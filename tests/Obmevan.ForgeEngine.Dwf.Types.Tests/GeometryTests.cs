@@ -1,3 +1,4 @@
+using System;
 using Obmevan.ForgeEngine.Dwf.Types.F2d.Common;
 using Xunit;
 
@@ -34,6 +35,20 @@ namespace Obmevan.ForgeEngine.Dwf.Types.Tests
         {
             Assert.True(Outline(0, 0, 10, 10, 5, 0, 0, 5, 10, 5).In(Square));
             Assert.False(new Polygon2().In(Square));
+        }
+
+        [Fact]
+        public void VectorArithmetic()
+        {
+            var v = new Vector2(3, 4).clampLength(0, 2);
+            Assert.Equal(1.2, v.x, 9);
+            Assert.Equal(1.6, v.y, 9);
+            Assert.Equal(1.5 * Math.PI, new Vector2(0, -1).angle(), 9);
+            var r = new Vector2(1, 0).rotateAround(new Vector2(0, 0), Math.PI / 2);
+            Assert.Equal(0, r.x, 9);
+            Assert.Equal(1, r.y, 9);
+            Assert.True(new Vector2(0, 0).normalize().equals(new Vector2(0, 0)));
+            Assert.True(new Vector2(1, 2).add(new Vector2(3, 4)).sub(new Vector2(1, 1)).equals(new Vector2(3, 5)));
         }
 
         [Fact]
