@@ -59,7 +59,12 @@ namespace ZenlaVia.Core.Tests.Jobs2
             Assert.Equal(File.ReadAllBytes(Path.Combine(trans, "process", "house.zip")), File.ReadAllBytes(merged));
         }
 
-        int State() => (int)JArray.Parse(File.ReadAllText(Path.Combine(server.Data, "trans.json")))[0]["transState"];
+        /// <summary>The source's state in the server's trans.json; -1 while the server is rewriting the file.</summary>
+        int State()
+        {
+            string json = File.ReadAllText(Path.Combine(server.Data, "trans.json"));
+            return json == "" ? -1 : (int)JArray.Parse(json)[0]["transState"];
+        }
 
         /// <summary>The installer's part: the converter (stubs/ForgeEngineRvtCLI) where the start-up looks for it.</summary>
         static void InstallConverter(string path)
