@@ -162,19 +162,19 @@ namespace ZenlaVia.Core.Utils
         }
 
         /// <summary>
-        /// 启动第一步：读取本地配置（代理设置、配置索引、当前平台的配置）到AppData
+        /// 启动第一步：读取配置（代理设置、配置索引、当前平台的配置；本地没有的向配置服务器取）到AppData
         /// </summary>
         public static void Step1_Init(object sender)
         {
             AppData.ProxySetInfo = ConfigurationService.Instance.LoadProxySet();
 
-            ConfigurationEntity index = ConfigurationService.Instance.LoadConfiguration(false);
+            ConfigurationEntity index = ConfigurationService.Instance.LoadConfiguration(true);
             if (index != null && index.Items.Count > 0)
             {
                 string bdipCode = !string.IsNullOrEmpty(AppData.BdipCode) && index.Items.ContainsKey(AppData.BdipCode)
                     ? AppData.BdipCode
                     : (AppData.InitBdipCodeList ?? index.Items.Keys.ToList()).FirstOrDefault(index.Items.ContainsKey) ?? index.Items.Keys.First();
-                ConfigurationItemEntity item = ConfigurationService.Instance.LoadConfigurationItem(bdipCode) ?? index.Items[bdipCode];
+                ConfigurationItemEntity item = ConfigurationService.Instance.LoadConfigurationItem(bdipCode, true) ?? index.Items[bdipCode];
                 AppData.InitByConfigurationItem(item);
             }
 

@@ -20,8 +20,8 @@ namespace ZenlaVia.Core.Tests.Jobs
     /// <summary>
     /// Runs stubs/BdipServer (built beside this repository) on 127.0.0.1:47613 with a temp data folder: the port
     /// the test App.config's settings point the version file and the date probe at (Mono reads app settings once).
-    /// Start(apiKind) points the core at it the way CoreExample does: the platform configuration comes from
-    /// the server into a temp configuration folder, Step1_Init reads it into AppData.
+    /// Start(apiKind) points the core at it the way CoreExample does: Step1_Init, on an empty configuration folder,
+    /// fetches the platform configuration from the server and reads it into AppData.
     /// </summary>
     public class JobsFixture : IDisposable
     {
@@ -93,8 +93,6 @@ namespace ZenlaVia.Core.Tests.Jobs
             AppData.LocalHttpServerUrlPrex = null;
             WpfApplicationHelper.ApplicationPath = conf;
             AppData.BdipConfigServerUrl = Url + "renrevia/";
-            ConfigurationService.Instance.LoadConfiguration(true);
-            ConfigurationService.Instance.LoadConfigurationItem(code, true);
             WpfApplicationHelper.Step1_Init(null);
             Assert.Equal(models, AppData.LocalModelFullPath);
             return models;
