@@ -105,7 +105,7 @@ namespace ZenlaVia.Core.Service
         public void AutomaticLogin(string str)
         {
             int startIndex = str.IndexOf("?") + 1;
-            str = str.Substring(startIndex, str.Length - 22);
+            str = str.Substring(startIndex).TrimEnd('/');
             string[] paraArray = str.Split(new[] { '&', '=' });
             string toJson = string.Empty;
             //命令

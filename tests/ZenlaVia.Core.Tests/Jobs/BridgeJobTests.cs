@@ -74,5 +74,30 @@ namespace ZenlaVia.Core.Tests.Jobs
                 LocalHttpServerService.Instance.OnClickMouseForLogin -= onLogin;
             }
         }
+
+        [Theory]
+        [InlineData("RenreVia://?command=popup&username=carol&password=c4rol&bdipCode=BdipA&fromCode=BdipA")]
+        [InlineData("RenreVia://?command=popup&username=carol&password=c4rol&bdipCode=BdipA&fromCode=BdipA/")]
+        public void The_browser_start_argument_logs_in_through_the_popup(string url)
+        {
+            var logins = new List<string>();
+            BaseService.OnClickMouseDelegateForLogin onLogin = (code, data, sender, e, user, password, command, bdipCode) =>
+            {
+                lock (logins) logins.Add(code + " " + user + " " + password + " " + bdipCode);
+            };
+            LocalHttpServerService.Instance.OnClickMouseForLogin += onLogin;
+            try
+            {
+                LocalHttpServerService.Instance.Stop();
+                LocalHttpServerService.Instance.AutomaticLoginRunning(url);
+                for (int i = 0; i < 50 && LocalHttpServerService.Instance.Running; i++) Thread.Sleep(100);
+                lock (logins) Assert.Equal(new[] { "command_popup_login carol c4rol BdipA" }, logins);
+            }
+            finally
+            {
+                LocalHttpServerService.Instance.Stop();
+                LocalHttpServerService.Instance.OnClickMouseForLogin -= onLogin;
+            }
+        }
     }
 }
