@@ -71,6 +71,7 @@ namespace RenreViaLoader.Tests
 
             Assert.Equal("font", File.ReadAllText(Path.Combine(target, "Fonts", "txt.shx")));
             Assert.True(File.Exists(Path.Combine(target, "RenreVia.exe")));
+            Assert.Equal(target, InstallService.Instance.RegistryReadInstallPath());
             Assert.Equal("install_process_start", events[0]);
             Assert.Equal("install_process_success", events[events.Count - 1]);
             Assert.Equal(100, percents[percents.Count - 1]);

@@ -15,7 +15,7 @@ namespace ZenlaVia.Core.Tests.Jobs
         static List<string> Move(string from, string to)
         {
             File.WriteAllText(Path.Combine(from, "models", "m7", "3d.svf"), "svf");
-            InstallService.Instance.RegistrySaveInstallPath(from);
+            InstallService.Instance.RegistrySaveInstallPath(from); // the program folder, as the installer records it
             InstallService.Instance.RegistrySaveInstallPathNew(to);
             WpfApplicationHelper.ApplicationPath = from;
             AppData.LocalModelFullPath = Path.Combine(from, "models");

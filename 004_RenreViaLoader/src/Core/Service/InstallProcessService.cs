@@ -91,6 +91,8 @@ namespace RenreViaLoader.Core.Service
                     EventBusService.Instance.OnClickMouseInvoke("install_process_doing", data, this, null);
                 }
 
+                // 安装路径：客户端（字体下载、迁移模型库）从这里读
+                InstallService.Instance.RegistrySaveInstallPath(targetAppPath);
                 RegistryKeyUtil.RegisteWindowsSelfProtocal2(installfileList, data.InstallPathEntityItem.TargetPath_Application_RenreVia_Exe);
 
                 BdipInstallInfoEntity installInfo = new BdipInstallInfoEntity();
