@@ -40,6 +40,7 @@ namespace RenreVia.UI.Win
             AutoUpdateService.Instance.OnClickMouse += AutoUpdate_OnClickMouse;
             EventBusService.Instance.OnClickMouse += EventBus_OnClickMouse;
             ModelFileUploadService.Instance.OnClickMouse += ModelFileUpload_OnClickMouse;
+            TongjiService.Instance.OnClickMouse += Tongji_OnClickMouse;
 
             ShowLogin();
         }
@@ -299,6 +300,17 @@ namespace RenreVia.UI.Win
                 string title = App.Language.Equals("en-US") ? (done ? "Upload finished" : "Uploading") : (done ? "模型上传完成" : "模型上传中");
                 ControllerHolder.Show(one.taskid, title, one.modelName, done ? 100 : one.UploadRate, done);
             }));
+        }
+
+        /// <summary>
+        /// 统计：开始时隐藏的浏览器打开心跳页（页面自己保持心跳），停止时离开
+        /// </summary>
+        private void Tongji_OnClickMouse(string eventCode, object data, object sender, EventArgs e)
+        {
+            if (EventCodeDefine.统计_开始 != eventCode && EventCodeDefine.统计_停止 != eventCode)
+                return;
+            string url = EventCodeDefine.统计_开始 == eventCode ? AppData.TongjiHeartbeatUrl : "about:blank";
+            Dispatcher.BeginInvoke(new Action(() => tongjiBrowser.Navigate(url)));
         }
 
         #endregion
