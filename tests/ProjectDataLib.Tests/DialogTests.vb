@@ -58,10 +58,10 @@ Public Class DialogTests
 End Class
 
 ''' <summary>
-''' A dialog test: needs SQLite and a display to show the dialogs on.
+''' A dialog test: needs a display to show the dialogs on.
 ''' </summary>
 Public Class DialogFactAttribute
-    Inherits SQLiteFactAttribute
+    Inherits FactAttribute
     Public Sub New()
         If Skip Is Nothing AndAlso Environment.OSVersion.Platform = PlatformID.Unix AndAlso String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
             Skip = "no display: run under xvfb-run"

@@ -7,7 +7,7 @@ Imports Xunit
 ''' The exports, each on the sample project database, started the way a caller starts them.
 ''' </summary>
 Public Class ExportTests
-    <SQLiteFact>
+    <Fact>
     Public Sub ExportSLMX_WritesEverySheetFromTheProject()
         Using db As New ProjectDb()
             Dim xls As String = Path.Combine(db.Folder, "out.xls")
@@ -36,7 +36,7 @@ Public Class ExportTests
         End Using
     End Sub
 
-    <SQLiteFact>
+    <Fact>
     Public Sub ExportSLMX1_CalledFirstWritesTheCombinedRebarAndInstallationSheets()
         Using db As New ProjectDb()
             g_db = Nothing
@@ -50,7 +50,7 @@ Public Class ExportTests
         End Using
     End Sub
 
-    <SQLiteFact>
+    <Fact>
     Public Sub ExportSLMXToSQLite_CalledFirstReplacesTheDivisionAndMeasureRows()
         Using db As New ProjectDb()
             g_db = Nothing
@@ -66,7 +66,7 @@ Public Class ExportTests
         End Using
     End Sub
 
-    <SQLiteFact>
+    <Fact>
     Public Sub ExportSLMXToSQLite_ProjectWithoutMeasureItems()
         Using db As New ProjectDb("delete from pub_qdk where is_cs=1")
             Dim target As String = OutputDb(db, "insert into CSQDDE (id, qd_no) values (1, 'kept')")

@@ -65,26 +65,3 @@ Public Class ProjectDb
         End Try
     End Sub
 End Class
-
-''' <summary>
-''' A test that needs System.Data.SQLite; skipped, with the reason, where its native
-''' SQLite.Interop.dll can't load (the package ships none for Linux arm64).
-''' </summary>
-Public Class SQLiteFactAttribute
-    Inherits FactAttribute
-    Private Shared ReadOnly reason As String = ProbeSQLite()
-    Public Sub New()
-        If reason IsNot Nothing Then Skip = reason
-    End Sub
-    Private Shared Function ProbeSQLite() As String
-        Try
-            Using conn As New SQLiteConnection("Data Source=:memory:")
-                conn.Open()
-            End Using
-            Return Nothing
-        Catch ex As Exception
-            Return "System.Data.SQLite 1.0.111 can't load its native SQLite.Interop.dll on " &
-                Runtime.InteropServices.RuntimeInformation.OSArchitecture.ToString() & ": " & ex.Message
-        End Try
-    End Function
-End Class

@@ -61,7 +61,7 @@ Public Class ViewTests
         End Try
     End Sub
 
-    <SQLiteFact>
+    <Fact>
     Public Sub DataInsert_MergesMatchingBeamEntriesIntoOneLine()
         Using db As New ProjectDb()
             g_db = New SqlDB.DbClass
