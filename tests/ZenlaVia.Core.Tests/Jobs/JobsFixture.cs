@@ -94,7 +94,9 @@ namespace ZenlaVia.Core.Tests.Jobs
             WpfApplicationHelper.ApplicationPath = conf;
             AppData.BdipConfigServerUrl = Url + "renrevia/";
             WpfApplicationHelper.Step1_Init(null);
+            Assert.Equal(code, AppData.BdipCode);
             Assert.Equal(models, AppData.LocalModelFullPath);
+            Assert.True(File.Exists(WpfApplicationHelper.GetApplicationConfPath(code)));
             return models;
         }
 
