@@ -267,9 +267,10 @@ namespace RenreViaLoader.Core.Utils
             {
                 rootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
             }
-            // The uninstall root is always the Wow6432Node path, even when the 64-bit view is
-            // open; a null result here will throw on the delete and create that follow.
-            RegistryKey tempRegistryKey_try = rootKey.OpenSubKey("SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall", true);
+            // The uninstall root is the Wow6432Node path on a 64-bit system, even when the 64-bit
+            // view is open, and the native path on a 32-bit system; a null result here will throw
+            // on the delete and create that follow.
+            RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(UninstallKeyPath(), true);
             string subKeyName = bdipInstallInfoEntity.RegistryKeyNodeName;
             try
             {
@@ -345,7 +346,7 @@ namespace RenreViaLoader.Core.Utils
             {
                 rootKey1 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
             }
-            RegistryKey tempRegistryKey_try1 = rootKey1.OpenSubKey("SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall", true);
+            RegistryKey tempRegistryKey_try1 = rootKey1.OpenSubKey(UninstallKeyPath(), true);
             var subKeyNames1 = tempRegistryKey_try1.GetSubKeyNames();
             string menuNameOne = InstallInfoDefine.menuNameOne.ToLower();
             string menuNameTwo = InstallInfoDefine.menuNameTwo.ToLower();
@@ -424,13 +425,13 @@ namespace RenreViaLoader.Core.Utils
                 {
                     rootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
                 }
-                RegistryKey tempRegistryKey_try = rootKey.OpenSubKey("SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall", true);
+                RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(UninstallKeyPath(), true);
                 foreach (var subKeyPath in installfileListEntity.RegeditUninstall)
                 {
                     try
                     {
-                        // Names in RegeditUninstall are taken relative to the Wow6432Node
-                        // uninstall key, the same root RegisteUninstallInfo writes to.
+                        // Names in RegeditUninstall are taken relative to the uninstall key,
+                        // the same root RegisteUninstallInfo writes to.
                         tempRegistryKey_try.DeleteSubKey(subKeyPath);
                     }
                     catch (Exception e)
@@ -459,7 +460,7 @@ namespace RenreViaLoader.Core.Utils
             {
                 rootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
             }
-            RegistryKey tempRegistryKey_try = rootKey.OpenSubKey("SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall", true);
+            RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(UninstallKeyPath(), false);
             var subKeyNames1 = tempRegistryKey_try.GetSubKeyNames();
             string menuNameOne = InstallInfoDefine.menuNameOne.ToLower();
             string menuNameTwo = InstallInfoDefine.menuNameTwo.ToLower();
@@ -537,6 +538,13 @@ namespace RenreViaLoader.Core.Utils
                 bdipInstallInfoOne = bdipInstallInfoEntities.LastOrDefault<BdipInstallInfoEntity>(c => c.ReadIsInstallerVersionTwo());
             }
             return bdipInstallInfoOne;
+        }
+
+        private static string UninstallKeyPath()
+        {
+            return Environment.Is64BitOperatingSystem
+                ? "SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall"
+                : "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
         }
     }
 }
