@@ -21,9 +21,8 @@ namespace RenreVia.UI.UC.Bar
         /// <summary>
         /// 登录界面引用
         /// </summary>
-        public CloseMinMaxBar(RenreVia.UI.UC.Panel.Login frm1)
+        public CloseMinMaxBar(RenreVia.UI.UC.Panel.Login frm1) : this()
         {
-            InitializeComponent();
             f1 = frm1;
         }
 
