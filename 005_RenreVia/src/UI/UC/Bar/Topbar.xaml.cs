@@ -117,7 +117,6 @@ namespace RenreVia.UI.UC.Bar {
 			// Runs on every tick, so the login cache is written again within a second after the
 			// file is emptied or removed.
 			RunTask();
-			Thread.Sleep(500);
 		}
 
 		/// <summary>
