@@ -827,6 +827,7 @@ namespace RenreVia.UI.UC.Panel
                     AppData.rootStr = "";
                     AppData.jsonFolder = new JArray();
                     AppData.jsonFiles = new JArray();
+                    AppData.FileList = new Dictionary<string, long>();
                     JArray jsonTreeMenu = new JArray();
                     //遍历文件夹
                     //获取所有的文件夹目录,将目录作为json文件参数上传
