@@ -301,6 +301,7 @@ namespace RenreVia.UI.UC.Panel {
 		}
 
 		private void LoadUserModelTree(bool clearCache = true) {
+			ClearCache();
 			long userid = AppData.MyInfo.id;
 			ResultEntity result = null;
 
@@ -638,7 +639,11 @@ namespace RenreVia.UI.UC.Panel {
 
 		}
 		private void backgroundWorkerMergeModel_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e) {
-
+			if (e.Error != null) {
+				this.IsShowMaskAlways = false;
+				maskGrid.Visibility = Visibility.Collapsed;
+				MessageBoxHelper.ShowMessageBox("", e.Error.Message, System.Windows.Forms.MessageBoxIcon.Hand);
+			}
 		}
 
 		private void backgroundWorkerCompareModel_DoWork(object sender, DoWorkEventArgs e) {
@@ -665,7 +670,11 @@ namespace RenreVia.UI.UC.Panel {
 			}));
 		}
 		private void backgroundWorkerCompareModel_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e) {
-
+			if (e.Error != null) {
+				this.IsShowMaskAlways = false;
+				maskGrid.Visibility = Visibility.Collapsed;
+				MessageBoxHelper.ShowMessageBox("", e.Error.Message, System.Windows.Forms.MessageBoxIcon.Hand);
+			}
 		}
 
 
@@ -713,8 +722,8 @@ namespace RenreVia.UI.UC.Panel {
 		}
 		/// <summary>
 		/// Merge needs a target folder, a non-empty name and at least two listed models. Compare
-		/// needs a non-empty name and IsReadyForDiff, and it does not check for a target folder
-		/// even though the compare worker reads SelectedModelFolder.
+		/// needs a target folder, a non-empty name and IsReadyForDiff, because the compare worker
+		/// reads SelectedModelFolder.
 		/// </summary>
 		private void RefreshMergeButton() {
 			//MergeButton
@@ -723,7 +732,7 @@ namespace RenreVia.UI.UC.Panel {
 			} else {
 				this.btnMergeModels.Selected = false;
 			}
-			if (!string.IsNullOrEmpty(this.multiModelName.Text) && SelectedPropertyNodeItemList.IsReadyForDiff) {
+			if (SelectedModelFolder != null && !string.IsNullOrEmpty(this.multiModelName.Text) && SelectedPropertyNodeItemList.IsReadyForDiff) {
 				this.btnCompareModels.Selected = true;
 			} else {
 				this.btnCompareModels.Selected = false;
