@@ -94,10 +94,11 @@ namespace RenreVia.Utils
         {
             // The file check uses the path as given on disk, while the image itself is loaded from
             // the pack resources.
-            if (File.Exists(imgPath))
+            BitmapImage bmp = GetBitmapImage(imgPath, false);
+            if (File.Exists(imgPath) || bmp != null)
             {
                 ImageBrush ibref = new ImageBrush();
-                ibref.ImageSource = GetBitmapImage(imgPath, false);
+                ibref.ImageSource = bmp;
                 return ibref;
             }
             return null;
