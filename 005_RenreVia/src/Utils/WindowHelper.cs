@@ -97,8 +97,7 @@ namespace RenreVia.Utils
         /// <param name="window"></param>
         public static void ExitFullscreen(this Window window)
         {
-            // Also passes for a window that is merely maximized, because IsFullscreen counts
-            // Maximized as full screen.
+            // Passes only for the window made full screen by GoFullscreen.
             if (!IsFullscreen(window))
                 return;
 
@@ -147,8 +146,8 @@ namespace RenreVia.Utils
             // Throws for null rather than returning false.
             if (window == null)
                 throw new ArgumentNullException("window");
-            // Any maximized window counts, not only the one made full screen here.
-            return _fullWindow == window || window.WindowState == WindowState.Maximized;
+            // Only the window made full screen here counts, not any maximized window.
+            return _fullWindow == window;
         }
 
         private static Window _fullWindow;
