@@ -218,7 +218,7 @@ namespace ZenlaVia.Core.Model.ModelTrans
         /// <summary>
         /// 模型是否成功转换Zip
         /// </summary>
-        public bool ModelTransZipSuccess => FileAccessHelper.FindAllSubFileCount(ModelCloudTransProcessPath, false) > 0 && !HasTranslateLog;
+        public bool ModelTransZipSuccess => FileAccessHelper.FindAllSubFileCount(ModelCloudTransProcessPath, false) > 0 && !HasTranslateLog && ProcessZipFileSuccess;
 
         /// <summary>
         /// 获取模型文件转换输出的Dpf Zip文件Block个数(大于等于1)
