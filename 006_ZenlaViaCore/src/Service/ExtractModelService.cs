@@ -404,6 +404,8 @@ namespace ZenlaVia.Core.Service
 			var proc = Process.Start(startInfo);
 			if (proc == null) return -1;
 
+			proc.BeginOutputReadLine();
+			proc.BeginErrorReadLine();
 			proc.WaitForExit();
 			var exitCode = proc.ExitCode;
 			proc.Close();
@@ -437,6 +439,8 @@ namespace ZenlaVia.Core.Service
 			var proc = Process.Start(startInfo);
 			if (proc == null) return -1;
 
+			proc.BeginOutputReadLine();
+			proc.BeginErrorReadLine();
 			proc.WaitForExit();
 
 			var exitCode = proc.ExitCode;
