@@ -134,7 +134,8 @@ namespace ZenlaVia.Core.Service
         #region ... GetFullLocalModelFileUrl ....
         public string GetFullLocalModelFileUrl(string remoteModelPath, string fileUrl)
         {
-            return AppData.LocalModelFullPath + fileUrl;
+            string localFileFullPath = Path.Combine(AppData.LocalModelFullPath, fileUrl);
+            return localFileFullPath == fileUrl ? AppData.LocalModelFullPath + fileUrl : localFileFullPath;
         }
         #endregion ///结束
 
