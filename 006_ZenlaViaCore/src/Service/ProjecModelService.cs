@@ -103,7 +103,7 @@ namespace ZenlaVia.Core.Service
                 string publickeyJmPath = System.Configuration.ConfigurationManager.AppSettings["RsaPrivateKeyXml"];
                 string path = CurrentUserDownStateFilePath;
                 string content = FileAccessHelper.ReaderTxtFile(path);
-                content = RSADecrypt(publickeyJmPath, content);
+                content = RSADecrypt(publickeyJmPath, content ?? string.Empty);
                 var resList = JsonHelper.Deserialize<Dictionary<string, ModelDownStateVto>>(content);
                 return resList == null ? new Dictionary<string, ModelDownStateVto>() : resList;
             }
