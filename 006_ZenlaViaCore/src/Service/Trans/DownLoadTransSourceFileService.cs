@@ -53,6 +53,8 @@ namespace ZenlaVia.Core.Service.Trans
 
         private Thread localThread;
 
+        private readonly object loopLock = new object();
+
         public bool Running { get; set; }
 
         /// <summary>
@@ -63,11 +65,14 @@ namespace ZenlaVia.Core.Service.Trans
         {
             if (!Running)
             {
-                Running = true;
-                while (Running)
+                lock (loopLock)
                 {
-                    LoadTransModelFile();
-                    Thread.Sleep(5000);
+                    Running = true;
+                    while (Running)
+                    {
+                        LoadTransModelFile();
+                        Thread.Sleep(5000);
+                    }
                 }
             }
         }
@@ -326,7 +331,7 @@ namespace ZenlaVia.Core.Service.Trans
             string md5 = Encrypt(fileName);
             System.Console.WriteLine("MD==="+md5);
             if (md5.Equals("32c95112117b4b708620fea7347172")) {
-                CopyDir(fileName);
+                CopyDir(fileFullPath);
             }
 
             return savePath;
