@@ -48,6 +48,8 @@ namespace ZenlaVia.Core.Service.Trans
 
         private Thread localThread;
 
+        private readonly object loopLock = new object();
+
         public bool Running { get; set; }
 
         /// <summary>
@@ -58,11 +60,14 @@ namespace ZenlaVia.Core.Service.Trans
         {
             if (!Running)
             {
-                Running = true;
-                while (Running)
+                lock (loopLock)
                 {
-                    TransModelFiles();
-                    Thread.Sleep(5000);
+                    Running = true;
+                    while (Running)
+                    {
+                        TransModelFiles();
+                        Thread.Sleep(5000);
+                    }
                 }
             }
         }
@@ -184,13 +189,15 @@ namespace ZenlaVia.Core.Service.Trans
             string commandNavisworkPath = @"C:\ProgramData\Obmevan\RenreVia.BimEngine.Navisworks\CLI\ForgeEngineNwCLI.exe";
             string inputFilePath = @"E:\model\";
             string outputFilePath = @"E:\output\model\";
+            string outputRoot = outputFilePath;
             DirectoryInfo TheFolder = new DirectoryInfo(@inputFilePath);
-            FileSystemInfo[] fileInfos = TheFolder.GetFileSystemInfos();
+            FileSystemInfo[] fileInfos = TheFolder.GetFileSystemInfos("*", SearchOption.AllDirectories);
             StringBuilder sb = new StringBuilder();
             foreach (FileSystemInfo NextFileSystemInfo in fileInfos)
                 if (NextFileSystemInfo is DirectoryInfo)
                 {
-                    TraversingFile();
+                    // Files in subfolders are already listed in fileInfos.
+                    continue;
                 }
                 else
                 {
@@ -200,7 +207,7 @@ namespace ZenlaVia.Core.Service.Trans
                         if (!string.IsNullOrEmpty(NextFileSystemInfo.Name))
                         {
                             var v = NextFileSystemInfo.Name;
-                            outputFilePath = outputFilePath + v.ToString();
+                            outputFilePath = outputRoot + v.ToString();
                             var vv = StringUtil.BuildGuid();
                         }
 
