@@ -215,13 +215,15 @@ namespace ZenlaVia.Core.Service.Trans
             string commandNavisworkPath = @"C:\ProgramData\Obmevan\Obmevan.ForgeEngine.Revit\CLI\ForgeEngineRvtCLI.exe";
             string inputFilePath = @"E:\model\";
             string outputFilePath = @"E:\output\model\";
+            string outputRoot = outputFilePath;
             DirectoryInfo TheFolder = new DirectoryInfo(@inputFilePath);
-            FileSystemInfo[] fileInfos = TheFolder.GetFileSystemInfos();
+            FileSystemInfo[] fileInfos = TheFolder.GetFileSystemInfos("*", SearchOption.AllDirectories);
             StringBuilder sb = new StringBuilder();
             foreach (FileSystemInfo NextFileSystemInfo in fileInfos)
                 if (NextFileSystemInfo is DirectoryInfo)
                 {
-                    TraversingFile();
+                    // Files in subfolders are already listed in fileInfos.
+                    continue;
                 }
                 else
                 {
@@ -231,7 +233,7 @@ namespace ZenlaVia.Core.Service.Trans
                         if (!string.IsNullOrEmpty(NextFileSystemInfo.Name))
                         {
                             var v = NextFileSystemInfo.Name;
-                            outputFilePath = outputFilePath + v.ToString();
+                            outputFilePath = outputRoot + v.ToString();
                             var vv = StringUtil.BuildGuid();
                         }
 
