@@ -122,9 +122,9 @@ namespace ZenlaVia.Core.Task
         public void RunTask(bool killPort)
         {
             // The port is chosen and written to nginx.conf before nginx starts, so the restart
-            // picks it up. With no free port, the config and AppData.serverPort keep their
-            // previous values.
-            int firstAvailablePort = GetFirstAvailablePort();
+            // picks it up. While nginx is running, or with no free port, the config and
+            // AppData.serverPort keep their previous values.
+            int firstAvailablePort = NginxService.Instance.Running ? -1 : GetFirstAvailablePort();
             if (firstAvailablePort != -1)
             {
                 updateNginxPort(firstAvailablePort);

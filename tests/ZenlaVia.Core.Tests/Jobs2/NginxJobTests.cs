@@ -39,6 +39,12 @@ namespace ZenlaVia.Core.Tests.Jobs2
                     Assert.True(BdipApi.CheckLocalServerUrl().ReadIsOk());
                     using (var wc = new WebClient())
                         Assert.Equal("model m1", wc.DownloadString("http://127.0.0.1:" + port + "/filebim/wendang/m1/3d.svf"));
+
+                    // the periodic run restarts nginx on the port it already holds
+                    BackgroundTask.Instance.RunTask();
+                    Assert.Equal(port, AppData.LocalServerPort);
+                    using (var wc = new WebClient())
+                        Assert.Equal("model m1", wc.DownloadString("http://127.0.0.1:" + port + "/filebim/wendang/m1/3d.svf"));
                 }
                 finally
                 {
