@@ -6,13 +6,13 @@ namespace ZenlaVia.Core.Task
 {
     public class LookTask : BaseTask
     {
-        private static AutoUpdateTask instance;
-        public static AutoUpdateTask Instance
+        private static LookTask instance;
+        public static LookTask Instance
         {
             get
             {
                 if (instance == null)
-                    instance = new AutoUpdateTask();
+                    instance = new LookTask();
                 return instance;
             }
             set
