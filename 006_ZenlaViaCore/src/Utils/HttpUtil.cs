@@ -157,7 +157,13 @@ namespace ZenlaVia.Core.Utils
                 if (lStartPos > 0)
                     myRequest.AddRange(lStartPos);
 
-                Stream ns = myRequest.GetResponse().GetResponseStream();
+                HttpWebResponse myResponse = (HttpWebResponse)myRequest.GetResponse();
+                if (lStartPos > 0 && myResponse.StatusCode != HttpStatusCode.PartialContent)
+                {
+                    fs.SetLength(0);
+                    fs.Seek(0, SeekOrigin.Begin);
+                }
+                Stream ns = myResponse.GetResponseStream();
                 byte[] nbytes = new byte[512];
                 int nReadSize = 0;
                 nReadSize = ns.Read(nbytes, 0, 512);
@@ -417,7 +423,12 @@ namespace ZenlaVia.Core.Utils
             }
 
             // The closing delimiter has no leading CRLF; it relies on the preceding text part
-            // ending with "\r\n".
+            // ending with "\r\n", or on the CRLF written after a file part with no text parts.
+            if (!string.IsNullOrEmpty(fileKeyName) && !string.IsNullOrEmpty(filePath) && stringDict.Count == 0)
+            {
+                var fileEndBytes = System.Text.Encoding.ASCII.GetBytes("\r\n");
+                memStream.Write(fileEndBytes, 0, fileEndBytes.Length);
+            }
             memStream.Write(endBoundary, 0, endBoundary.Length);
             // The whole body, file included, is buffered in memory so its exact length is known
             // before the request stream opens.

@@ -1,9 +1,13 @@
 using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Text;
 using Xunit;
 using ZenlaVia.Core.Commons;
 using ZenlaVia.Core.Model.Api;
 using ZenlaVia.Core.Model.Down;
 using ZenlaVia.Core.Service;
+using ZenlaVia.Core.Utils;
 
 namespace ZenlaVia.Core.Tests.Jobs
 {
@@ -42,6 +46,32 @@ namespace ZenlaVia.Core.Tests.Jobs
             var state = service.ModelDownStateList["7_2"];
             Assert.Equal(ConstantDefine.DownloadState.下载成功, state.DownState);
             Assert.Equal(2, state.FileDownCount);
+        }
+
+        [Fact]
+        public void A_server_that_ignores_the_range_sends_the_whole_file_which_replaces_the_cut_off_one()
+        {
+            var free = new TcpListener(IPAddress.Loopback, 0);
+            free.Start();
+            string url = "http://127.0.0.1:" + ((IPEndPoint)free.LocalEndpoint).Port + "/";
+            free.Stop();
+            using (var listener = new HttpListener())
+            {
+                listener.Prefixes.Add(url);
+                listener.Start();
+                listener.BeginGetContext(r =>
+                {
+                    var res = listener.EndGetContext(r).Response;
+                    byte[] body = Encoding.UTF8.GetBytes("properties of model 7");
+                    res.OutputStream.Write(body, 0, body.Length);
+                    res.Close();
+                }, null);
+                string file = Path.Combine(JobsFixture.TempDir("range"), "0.pf");
+                File.WriteAllText(file, "properties");
+
+                Assert.True(HttpUtil.DownloadFile(url + "0.pf", file, false));
+                Assert.Equal("properties of model 7", File.ReadAllText(file));
+            }
         }
     }
 }
