@@ -198,8 +198,11 @@ namespace ZenlaVia.Core.Utils
                     WorkingDirectory = System.IO.Path.GetDirectoryName(batRunFile)
                 };
                 process = Process.Start(info);
-                // stdout and stderr are redirected but never read, so a script that writes a lot
-                // can fill the pipe and block, and then WaitForExit does not return.
+                // stdin is closed and stdout and stderr are drained in the background, so the
+                // script cannot wait for input or block on a full pipe.
+                process.StandardInput.Close();
+                process.BeginOutputReadLine();
+                process.BeginErrorReadLine();
                 process.WaitForExit();//同步等待 CMD 命令执行完退出进程再继续执行(否则不刷文件)
                 process.Close();
             }
@@ -237,11 +240,6 @@ namespace ZenlaVia.Core.Utils
 
                 if (progressCallback != null)
                 {
-                    // Reading starts before the handlers are added, so the first lines could
-                    // arrive with no handler attached.
-                    process.BeginOutputReadLine();
-                    process.BeginErrorReadLine();
-
                     int uploadingProgress = 0;
                     int processingProgress = 0;
                     int downloadProgress = 0;
@@ -253,23 +251,24 @@ namespace ZenlaVia.Core.Utils
                             return;
 
                         Debug.WriteLine("OutputDataReceived: " + e.Data);
+                        int parsed;
 
                         if (e.Data.StartsWith("Uploading"))
                         {
                             string progressStr = e.Data.Substring("Uploading".Length).Replace("%", "");
                             // The text after the keyword must be a whole number and may end with
-                            // "%"; anything else throws on the reader thread, outside this catch.
-                            uploadingProgress = int.Parse(progressStr);
+                            // "%"; anything else is ignored and the previous value is kept.
+                            if (int.TryParse(progressStr, out parsed)) uploadingProgress = parsed;
                         }
                         else if (e.Data.StartsWith("Processing"))
                         {
                             string progressStr = e.Data.Substring("Processing".Length).Replace("%", "");
-                            processingProgress = int.Parse(progressStr);
+                            if (int.TryParse(progressStr, out parsed)) processingProgress = parsed;
                         }
                         else if (e.Data.StartsWith("Downloading"))
                         {
                             string progressStr = e.Data.Substring("Downloading".Length).Replace("%", "");
-                            downloadProgress = int.Parse(progressStr);
+                            if (int.TryParse(progressStr, out parsed)) downloadProgress = parsed;
                         }
 
                         // The weights are 20% upload, 60% processing and 20% download. For example
@@ -290,8 +289,10 @@ namespace ZenlaVia.Core.Utils
                     };
                 }
 
-                // Without a callback, the redirected output is never read, so a child that writes
-                // a lot can block on a full pipe.
+                // The redirected output is read with or without a callback, so the child cannot
+                // block on a full pipe.
+                process.BeginOutputReadLine();
+                process.BeginErrorReadLine();
                 process.WaitForExit();
 
                 int exitCode = process.ExitCode;
@@ -304,9 +305,9 @@ namespace ZenlaVia.Core.Utils
                 Console.WriteLine("Exception Occurred :{0},{1}", ex.Message, ex.StackTrace.ToString());
                 LogService.Log(ex.Message, ex.StackTrace);
 
-                // An exception also returns 0, so callers cannot tell failure from success by the
+                // An exception returns -1, so callers can tell failure from success by the
                 // return value.
-                return 0;
+                return -1;
             }
         }
 

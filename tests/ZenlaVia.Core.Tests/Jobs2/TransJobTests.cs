@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Security.Cryptography;
@@ -57,6 +58,17 @@ namespace ZenlaVia.Core.Tests.Jobs2
             Assert.EndsWith("house.rvt", (string)task["sourcefile"]);
             string merged = Directory.GetFiles(Path.Combine(server.Data, "files", "models"), "g1.zip", SearchOption.AllDirectories).Single();
             Assert.Equal(File.ReadAllBytes(Path.Combine(trans, "process", "house.zip")), File.ReadAllBytes(merged));
+        }
+
+        [Fact]
+        public void A_converter_line_without_a_percentage_keeps_the_progress_it_had()
+        {
+            string script = Path.Combine(JobsFixture.TempDir("cli"), "cli.sh");
+            File.WriteAllText(script, "echo 'Uploading 100%'\necho 'Processing model'\necho 'Processing 50%'\n");
+            var progress = new List<int>();
+
+            Assert.Equal(0, SystemUtil.RunExeBatProcess("/bin/sh", script, p => progress.Add(p)));
+            Assert.Equal(new[] { 20, 50 }, progress);
         }
 
         /// <summary>The source's state in the server's trans.json; -1 while the server is rewriting the file.</summary>
