@@ -391,6 +391,7 @@ namespace ZenlaVia.Core.Utils
                                 continue;
                             }
 
+                            Directory.CreateDirectory(Path.GetDirectoryName(fileName));
                             fileStream = File.Create(fileName);
                             int size = 2048;
                             byte[] data = new byte[size];
