@@ -51,7 +51,9 @@ namespace RenreVia.BimEngine.Revit.Core.Api
             parameters.Add("otherinfo", otherinfo);
             parameters.Add("currentClientVersion", currentClientVersion);
             parameters.Add("isDto", "1");
-            return CallApi(ApiDefine.CloudBdipLogin.Url, parameters);
+            ResultEntity loginResult = CallApi(ApiDefine.CloudBdipLogin.Url, parameters);
+            loginResult.url = ApiDefine.CloudBdipLogin.Url;
+            return loginResult;
         }
         /// <summary>
         /// 获取模型转换列表跳转url
