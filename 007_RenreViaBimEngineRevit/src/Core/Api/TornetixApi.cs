@@ -19,7 +19,10 @@ namespace RenreVia.BimEngine.Revit.Core.Api
             p.Add("osystem", osystem);
             p.Add("otherinfo", otherinfo);
             p.Add("currentClientVersion", currentClientVersion);
-            return CallApi(ApiDefine.Login.Url, p);
+            ResultEntity result = CallApi(ApiDefine.Login.Url, p, 2);
+            p.Remove("password");
+            result.url = ApiDefine.Login.Url + "?" + HttpUtil.ParseParametersToString(p);
+            return result;
         }
         public static ResultEntity GetUserProjects(int userid)
         {
