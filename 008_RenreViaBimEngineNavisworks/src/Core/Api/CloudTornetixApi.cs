@@ -58,7 +58,9 @@ namespace RenreVia.BimEngine.Navisworks.Core.Api
             parameters.Add("currentClientVersion", currentClientVersion);
             //旧的接口 传参为1 表示返回完整格式
             parameters.Add("isDto", "1");
-            return CallApi(ApiDefine.CloudTornetixLogin.Url, parameters);
+            ResultEntity loginResult = CallApi(ApiDefine.CloudTornetixLogin.Url, parameters);
+            loginResult.url = ApiDefine.CloudTornetixLogin.Url;
+            return loginResult;
         }
 
         /// <summary>
