@@ -29,7 +29,7 @@ namespace RenreVia.BimEngine.Navisworks.Core.Api
             parameters.Add("otherinfo", otherinfo);
             parameters.Add("currentClientVersion", currentClientVersion);
 
-            return CallApi(ApiDefine.Login.Url, parameters);
+            return CallApi(ApiDefine.Login.Url, parameters, 2);
         }
 
         /// <summary>
@@ -218,7 +218,12 @@ namespace RenreVia.BimEngine.Navisworks.Core.Api
 
             parameters.Add("MasterNavVer", Settings.Default.AppVersion);
 
-            var debugUrl = url + "?" + HttpUtil.ParseParametersToString(parameters);
+            var debugParameters = new Dictionary<string, string>(parameters);
+            if (debugParameters.ContainsKey("password"))
+            {
+                debugParameters["password"] = "***";
+            }
+            var debugUrl = url + "?" + HttpUtil.ParseParametersToString(debugParameters);
 
             string returnString = null;
             ResultEntity resultEntity = null;
