@@ -1184,7 +1184,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
 
             // On OK, an empty name shows the blank-name message and reopens the rename dialog. The
             // loop ends once a name is entered, and returns from the whole handler if the dialog
-            // answers No.
+            // answers anything other than OK.
             if (formRename.DialogResult == DialogResult.OK)
             {
                 modelName = FormHelper.renameStr;
@@ -1197,14 +1197,14 @@ namespace RenreVia.BimEngine.Navisworks.UI
                         formRename.ShowDialog();
                         modelName = FormHelper.renameStr;
                     }
-                    if (formRename.DialogResult == DialogResult.No)
+                    if (formRename.DialogResult != DialogResult.OK)
                     {
                         return;
                     }
                 }
             }
-            // No from the rename dialog aborts before any feature or config is changed.
-            if (formRename.DialogResult == DialogResult.No)
+            // Any answer other than OK from the rename dialog aborts before any feature or config is changed.
+            if (formRename.DialogResult != DialogResult.OK)
             {
                 
                 return;
@@ -1504,7 +1504,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
                 RedirectStandardOutput = true
             };
             var proc = System.Diagnostics.Process.Start(psi);
-            if (!proc?.Start() ?? true) return null;
+            if (proc == null) return null;
 
             // Reading standard output to the end blocks until the tool closes it, which makes this
             // call synchronous for its caller.
@@ -1533,7 +1533,7 @@ namespace RenreVia.BimEngine.Navisworks.UI
                 RedirectStandardOutput = true
             };
             var proc = System.Diagnostics.Process.Start(psi);
-            if (!proc?.Start() ?? true) return null;
+            if (proc == null) return null;
 
             return proc;
         }
