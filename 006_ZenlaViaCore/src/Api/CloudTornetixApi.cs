@@ -80,7 +80,9 @@ namespace ZenlaVia.Core.Api
             parameters.Add("otherinfo", otherinfo);
             parameters.Add("currentClientVersion", currentClientVersion);
             parameters.Add("isDto", "1");
-            return CallApi(ApiDefine.CloudBdipLogin.Url, parameters);
+            ResultEntity loginResult = CallApi(ApiDefine.CloudBdipLogin.Url, parameters);
+            loginResult.url = ApiDefine.CloudBdipLogin.Url;
+            return loginResult;
         }
 
         /// <summary>
