@@ -383,6 +383,8 @@ namespace ZenlaVia.Core.Service
             if (process == null)
                 return -1;
 
+            process.BeginOutputReadLine();
+            process.BeginErrorReadLine();
             process.WaitForExit();
             int exitCode = process.ExitCode;
             process.Close();
@@ -423,6 +425,8 @@ namespace ZenlaVia.Core.Service
             if (process == null)
                 return -1;
 
+            process.BeginOutputReadLine();
+            process.BeginErrorReadLine();
             process.WaitForExit();
             int exitCode = process.ExitCode;
             process.Close();
