@@ -231,9 +231,10 @@ namespace ZenlaVia.Core.Utils
         public static void RegisteUninstallInfo(string version, string installLoaction, string uninstallExePath, string installFileList, InstallfileListEntity installfileListEntity, string displayName = "RenreVia", string companyName = "示例软件有限公司", string companyUrl = "http://www.vendor.example")
         {
             RegistryKey nodeKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, (Environment.Is64BitOperatingSystem ? RegistryView.Registry64 : RegistryView.Registry32));
-            // The Wow6432Node Uninstall path is opened explicitly. A missing key gives null here,
-            // and a process without write rights throws; neither is caught.
-            RegistryKey nodeKeySoftware = nodeKey.OpenSubKey("SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall", true);
+            // The Uninstall path is opened explicitly: Wow6432Node on a 64-bit system, the native
+            // path on a 32-bit one. A missing key gives null here, and a process without write
+            // rights throws; neither is caught.
+            RegistryKey nodeKeySoftware = nodeKey.OpenSubKey(UninstallKeyPath(), true);
 
             // One entry per version: version "1.2.0" gives "<protocol subkey> 1.2.0", so versions
             // do not overwrite each other.
@@ -304,7 +305,7 @@ namespace ZenlaVia.Core.Utils
             {
                 RegistryKey nodeKeyLocalMachine = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, (Environment.Is64BitOperatingSystem ? RegistryView.Registry64 : RegistryView.Registry32));
                 // Same path the uninstall entry was written to in RegisteUninstallInfo.
-                RegistryKey nodeKeyUninstall = nodeKeyLocalMachine.OpenSubKey("SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall", true);
+                RegistryKey nodeKeyUninstall = nodeKeyLocalMachine.OpenSubKey(UninstallKeyPath(), true);
                 foreach (var item in entity.RegeditUninstall)
                 {
                     try
@@ -318,6 +319,13 @@ namespace ZenlaVia.Core.Utils
                 }
             }
             return true;
+        }
+
+        private static string UninstallKeyPath()
+        {
+            return Environment.Is64BitOperatingSystem
+                ? "SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall"
+                : "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
         }
 
         /// <summary>  
