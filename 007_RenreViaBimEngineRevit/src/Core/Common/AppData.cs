@@ -49,14 +49,14 @@ namespace RenreVia.BimEngine.Revit.Core.Common
             string r = string.Empty;
             if (IsApiKind2Cloud)
             {
-                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + loginid + "&credential=" + password;
+                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + System.Uri.EscapeDataString(loginid ?? string.Empty) + "&credential=" + System.Uri.EscapeDataString(password ?? string.Empty);
             }
             else
             {
                 r = BdipServerVerifyLoginUrl;
                 if (r != null)
                 {
-                    r = string.Format(r, loginid, password);
+                    r = string.Format(r, System.Uri.EscapeDataString(loginid ?? string.Empty), System.Uri.EscapeDataString(password ?? string.Empty));
                 }
             }
             return r;
