@@ -30,7 +30,7 @@ namespace ZenlaVia.Core.Tests.Jobs
 
         public JobsFixture()
         {
-            Jobs2.MonoConfig.Keep();
+            MonoConfig.Keep();
             Data = TempDir("bdip");
             const int port = 47613;
             Url = "http://127.0.0.1:" + port + "/";

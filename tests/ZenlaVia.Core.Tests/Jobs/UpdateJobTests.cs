@@ -4,10 +4,9 @@ using System.Threading;
 using Xunit;
 using ZenlaVia.Core.Model.Update;
 using ZenlaVia.Core.Task;
-using ZenlaVia.Core.Tests.Jobs;
 using ZenlaVia.Core.Utils;
 
-namespace ZenlaVia.Core.Tests.Jobs2
+namespace ZenlaVia.Core.Tests.Jobs
 {
     [Collection("Jobs")]
     public class UpdateJobTests

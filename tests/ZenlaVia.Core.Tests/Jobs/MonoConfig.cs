@@ -3,7 +3,7 @@ using System.Configuration;
 using System.Reflection;
 using ZenlaVia.Core.Utils;
 
-namespace ZenlaVia.Core.Tests.Jobs2
+namespace ZenlaVia.Core.Tests.Jobs
 {
     /// <summary>
     /// Under the test host on Mono, the first URL-encoding of a "/" in a request (HttpUtil → HttpUtility) loads System.Web's

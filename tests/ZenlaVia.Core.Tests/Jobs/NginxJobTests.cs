@@ -7,7 +7,7 @@ using ZenlaVia.Core.Commons;
 using ZenlaVia.Core.Task;
 using ZenlaVia.Core.Utils;
 
-namespace ZenlaVia.Core.Tests.Jobs2
+namespace ZenlaVia.Core.Tests.Jobs
 {
     public class NginxJobTests
     {

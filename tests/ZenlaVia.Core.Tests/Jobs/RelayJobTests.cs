@@ -3,7 +3,7 @@ using Xunit;
 using ZenlaVia.Core.Service;
 using ZenlaVia.Core.Task;
 
-namespace ZenlaVia.Core.Tests.Jobs2
+namespace ZenlaVia.Core.Tests.Jobs
 {
     public class RelayJobTests
     {

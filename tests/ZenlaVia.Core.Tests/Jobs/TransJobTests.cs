@@ -9,10 +9,9 @@ using Xunit;
 using ZenlaVia.Core.Commons;
 using ZenlaVia.Core.Service.Trans;
 using ZenlaVia.Core.Task.Trans;
-using ZenlaVia.Core.Tests.Jobs;
 using ZenlaVia.Core.Utils;
 
-namespace ZenlaVia.Core.Tests.Jobs2
+namespace ZenlaVia.Core.Tests.Jobs
 {
     [Collection("Jobs")]
     public class TransJobTests

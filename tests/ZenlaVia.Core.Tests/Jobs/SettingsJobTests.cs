@@ -8,9 +8,8 @@ using ZenlaVia.Core.Commons;
 using ZenlaVia.Core.Model.Version;
 using ZenlaVia.Core.Service;
 using ZenlaVia.Core.Task;
-using ZenlaVia.Core.Tests.Jobs;
 
-namespace ZenlaVia.Core.Tests.Jobs2
+namespace ZenlaVia.Core.Tests.Jobs
 {
     [Collection("Jobs")]
     public class SettingsJobTests
