@@ -321,7 +321,7 @@ namespace ZenlaVia.Core.Utils
             return true;
         }
 
-        private static string UninstallKeyPath()
+        public static string UninstallKeyPath()
         {
             return Environment.Is64BitOperatingSystem
                 ? "SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall"

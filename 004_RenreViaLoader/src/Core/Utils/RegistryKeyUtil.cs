@@ -270,7 +270,7 @@ namespace RenreViaLoader.Core.Utils
             // The uninstall root is the Wow6432Node path on a 64-bit system, even when the 64-bit
             // view is open, and the native path on a 32-bit system; a null result here will throw
             // on the delete and create that follow.
-            RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(UninstallKeyPath(), true);
+            RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(ZenlaVia.Core.Utils.RegistryKeyUtil.UninstallKeyPath(), true);
             string subKeyName = bdipInstallInfoEntity.RegistryKeyNodeName;
             try
             {
@@ -346,7 +346,7 @@ namespace RenreViaLoader.Core.Utils
             {
                 rootKey1 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
             }
-            RegistryKey tempRegistryKey_try1 = rootKey1.OpenSubKey(UninstallKeyPath(), true);
+            RegistryKey tempRegistryKey_try1 = rootKey1.OpenSubKey(ZenlaVia.Core.Utils.RegistryKeyUtil.UninstallKeyPath(), true);
             var subKeyNames1 = tempRegistryKey_try1.GetSubKeyNames();
             string menuNameOne = InstallInfoDefine.menuNameOne.ToLower();
             string menuNameTwo = InstallInfoDefine.menuNameTwo.ToLower();
@@ -425,7 +425,7 @@ namespace RenreViaLoader.Core.Utils
                 {
                     rootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
                 }
-                RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(UninstallKeyPath(), true);
+                RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(ZenlaVia.Core.Utils.RegistryKeyUtil.UninstallKeyPath(), true);
                 foreach (var subKeyPath in installfileListEntity.RegeditUninstall)
                 {
                     try
@@ -460,7 +460,7 @@ namespace RenreViaLoader.Core.Utils
             {
                 rootKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32);
             }
-            RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(UninstallKeyPath(), false);
+            RegistryKey tempRegistryKey_try = rootKey.OpenSubKey(ZenlaVia.Core.Utils.RegistryKeyUtil.UninstallKeyPath(), false);
             var subKeyNames1 = tempRegistryKey_try.GetSubKeyNames();
             string menuNameOne = InstallInfoDefine.menuNameOne.ToLower();
             string menuNameTwo = InstallInfoDefine.menuNameTwo.ToLower();
@@ -538,13 +538,6 @@ namespace RenreViaLoader.Core.Utils
                 bdipInstallInfoOne = bdipInstallInfoEntities.LastOrDefault<BdipInstallInfoEntity>(c => c.ReadIsInstallerVersionTwo());
             }
             return bdipInstallInfoOne;
-        }
-
-        private static string UninstallKeyPath()
-        {
-            return Environment.Is64BitOperatingSystem
-                ? "SOFTWARE\\Wow6432Node\\Microsoft\\Windows\\CurrentVersion\\Uninstall"
-                : "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
         }
     }
 }
