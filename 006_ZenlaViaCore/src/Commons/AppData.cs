@@ -291,14 +291,14 @@ namespace ZenlaVia.Core.Commons
             string r = string.Empty;
             if (IsApiKind2Cloud)
             {
-                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + Uri.EscapeDataString(loginid ?? string.Empty) + "&credential=" + Uri.EscapeDataString(password ?? string.Empty);
+                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + HttpUtil.UrlEncode(loginid) + "&credential=" + HttpUtil.UrlEncode(password);
             }
             else
             {
                 r = HKServerVerifyLoginUrl;
                 if (r != null)
                 {
-                    r = string.Format(r, Uri.EscapeDataString(loginid ?? string.Empty), Uri.EscapeDataString(password ?? string.Empty), languageid);
+                    r = string.Format(r, HttpUtil.UrlEncode(loginid), HttpUtil.UrlEncode(password), languageid);
                 }
             }
             return r;
@@ -342,14 +342,14 @@ namespace ZenlaVia.Core.Commons
             string r = string.Empty;
             if (IsApiKind2Cloud)
             {
-                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + Uri.EscapeDataString(loginid ?? string.Empty) + "&credential=" + Uri.EscapeDataString(password ?? string.Empty);
+                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + HttpUtil.UrlEncode(loginid) + "&credential=" + HttpUtil.UrlEncode(password);
             }
             else
             {
                 r = BdipServerVerifyLoginUrl;
                 if (r != null)
                 {
-                    r = string.Format(r, Uri.EscapeDataString(loginid ?? string.Empty), Uri.EscapeDataString(password ?? string.Empty));
+                    r = string.Format(r, HttpUtil.UrlEncode(loginid), HttpUtil.UrlEncode(password));
                 }
             }
             return r;
@@ -360,12 +360,12 @@ namespace ZenlaVia.Core.Commons
             string r = string.Empty;
             if (IsApiKind2Cloud)
             {
-                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + Uri.EscapeDataString(loginid ?? string.Empty) + "&credential=" + Uri.EscapeDataString(password ?? string.Empty) + "&userId=" + userId + "&treeId=" + treeId ?? "";
+                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + HttpUtil.UrlEncode(loginid) + "&credential=" + HttpUtil.UrlEncode(password) + "&userId=" + userId + "&treeId=" + treeId ?? "";
             }
             else
             {
                 r = string.Format(BdipModelServerUrlTemplat, projectid, treeId);
-                r = string.Format(BdipServerVerifyLoginUrlTemplat, Uri.EscapeDataString(loginid ?? string.Empty), Uri.EscapeDataString(password ?? string.Empty), r);
+                r = string.Format(BdipServerVerifyLoginUrlTemplat, HttpUtil.UrlEncode(loginid), HttpUtil.UrlEncode(password), r);
             }
             return r;
         }
@@ -374,12 +374,12 @@ namespace ZenlaVia.Core.Commons
             string r = string.Empty;
             if (IsApiKind2Cloud)
             {
-                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + Uri.EscapeDataString(loginid ?? string.Empty) + "&credential=" + Uri.EscapeDataString(password ?? string.Empty) + "&userId=" + userId + "&treeId=" + treeId ?? "";
+                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + HttpUtil.UrlEncode(loginid) + "&credential=" + HttpUtil.UrlEncode(password) + "&userId=" + userId + "&treeId=" + treeId ?? "";
             }
             else
             {
                 r = string.Format(BdipModelServerUrlTemplat, projectid, treeId);
-                r = string.Format(BdipServerVerifyLoginUrlTemplat, Uri.EscapeDataString(loginid ?? string.Empty), Uri.EscapeDataString(password ?? string.Empty), r);
+                r = string.Format(BdipServerVerifyLoginUrlTemplat, HttpUtil.UrlEncode(loginid), HttpUtil.UrlEncode(password), r);
             }
             r += "&splitModel=" + splitModel.ToString().ToLower();//SplitModel
             return r;

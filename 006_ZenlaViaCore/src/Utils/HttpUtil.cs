@@ -222,10 +222,18 @@ namespace ZenlaVia.Core.Utils
             foreach (string key in parameters.Keys)
             {
                 string value = parameters[key];
-                res += "&" + key + "=" + HttpUtility.UrlEncode(value, System.Text.Encoding.UTF8);
+                res += "&" + key + "=" + UrlEncode(value);
             }
 
             return res;
+        }
+
+        /// <summary>
+        /// A query-string value, UTF-8 URL-encoded; null stays null.
+        /// </summary>
+        public static string UrlEncode(string value)
+        {
+            return HttpUtility.UrlEncode(value, System.Text.Encoding.UTF8);
         }
 
         

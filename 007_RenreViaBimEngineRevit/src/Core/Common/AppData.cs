@@ -49,14 +49,14 @@ namespace RenreVia.BimEngine.Revit.Core.Common
             string r = string.Empty;
             if (IsApiKind2Cloud)
             {
-                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + System.Uri.EscapeDataString(loginid ?? string.Empty) + "&credential=" + System.Uri.EscapeDataString(password ?? string.Empty);
+                r = ApiDefine.CloudBdipGotoModelPage.Url + "?identifier=" + ZenlaVia.Core.Utils.HttpUtil.UrlEncode(loginid) + "&credential=" + ZenlaVia.Core.Utils.HttpUtil.UrlEncode(password);
             }
             else
             {
                 r = BdipServerVerifyLoginUrl;
                 if (r != null)
                 {
-                    r = string.Format(r, System.Uri.EscapeDataString(loginid ?? string.Empty), System.Uri.EscapeDataString(password ?? string.Empty));
+                    r = string.Format(r, ZenlaVia.Core.Utils.HttpUtil.UrlEncode(loginid), ZenlaVia.Core.Utils.HttpUtil.UrlEncode(password));
                 }
             }
             return r;

@@ -93,12 +93,12 @@ namespace RenreVia.BimEngine.Navisworks.Core.Common
             string r = string.Empty;
             if (IsApiKind2Cloud)
             {
-                r = ApiDefine.CloudTornetixGotoModelPage.Url + "?identifier=" + Uri.EscapeDataString(loginid ?? string.Empty) + "&credential=" + Uri.EscapeDataString(password ?? string.Empty) + "&userId=" + userId + "&treeId=" + treeId;
+                r = ApiDefine.CloudTornetixGotoModelPage.Url + "?identifier=" + ZenlaVia.Core.Utils.HttpUtil.UrlEncode(loginid) + "&credential=" + ZenlaVia.Core.Utils.HttpUtil.UrlEncode(password) + "&userId=" + userId + "&treeId=" + treeId;
             }
             else
             {
                 r = string.Format(BdipModelServerUrlTemplat, projectid, treeId);
-                r = string.Format(BdipServerVerifyLoginUrlTemplat, Uri.EscapeDataString(loginid ?? string.Empty), Uri.EscapeDataString(password ?? string.Empty), r);
+                r = string.Format(BdipServerVerifyLoginUrlTemplat, ZenlaVia.Core.Utils.HttpUtil.UrlEncode(loginid), ZenlaVia.Core.Utils.HttpUtil.UrlEncode(password), r);
             }
             return r;
         }
