@@ -418,6 +418,12 @@ namespace ZenlaVia.Core.Utils
                 {
                     memStream.Write(buffer, 0, bytesRead);
                 }
+                // With no text parts, the CRLF that ends the file bytes is written here.
+                if (stringDict.Count == 0)
+                {
+                    var fileEndBytes = System.Text.Encoding.ASCII.GetBytes("\r\n");
+                    memStream.Write(fileEndBytes, 0, fileEndBytes.Length);
+                }
             }
 
             // Each text part starts with CRLF. That CRLF also ends the file bytes written before
@@ -432,11 +438,6 @@ namespace ZenlaVia.Core.Utils
 
             // The closing delimiter has no leading CRLF; it relies on the preceding text part
             // ending with "\r\n", or on the CRLF written after a file part with no text parts.
-            if (!string.IsNullOrEmpty(fileKeyName) && !string.IsNullOrEmpty(filePath) && stringDict.Count == 0)
-            {
-                var fileEndBytes = System.Text.Encoding.ASCII.GetBytes("\r\n");
-                memStream.Write(fileEndBytes, 0, fileEndBytes.Length);
-            }
             memStream.Write(endBoundary, 0, endBoundary.Length);
             // The whole body, file included, is buffered in memory so its exact length is known
             // before the request stream opens.

@@ -670,11 +670,7 @@ namespace RenreVia.UI.UC.Panel {
 			}));
 		}
 		private void backgroundWorkerCompareModel_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e) {
-			if (e.Error != null) {
-				this.IsShowMaskAlways = false;
-				maskGrid.Visibility = Visibility.Collapsed;
-				MessageBoxHelper.ShowMessageBox("", e.Error.Message, System.Windows.Forms.MessageBoxIcon.Hand);
-			}
+			backgroundWorkerMergeModel_RunWorkerCompleted(sender, e);
 		}
 
 
