@@ -604,7 +604,7 @@ Public Class GCLReverserClass
                 Return 1
             End If
         End If
-        If data1.qd_no <> data2.qd_no Then
+        If Trim(data1.qd_no) <> Trim(data2.qd_no) Then
             If Trim(data1.qd_no) < Trim(data2.qd_no) Then
                 Return -1
             Else
