@@ -125,7 +125,7 @@ Partial Public Class DataOutput
                         Exit Select
                 End Select
                 sheetNum = sheetNum + 1
-                rowIndex = 0
+                rowIndex = 1
             End If
         Next
 
