@@ -206,7 +206,7 @@ Partial Public Class DataOutput
 
                 End Select
                 sheetNum += 1
-                rowNum = 0
+                rowNum = 1
             End If
         Next
 
@@ -262,7 +262,7 @@ Partial Public Class DataOutput
         headerStyle.BorderBottom = BorderStyle.Thin
         headerStyle.BorderRight = BorderStyle.Thin
         headerStyle.BorderTop = BorderStyle.Thin
-        headerStyle.BorderBottom = BorderStyle.Thin
+        headerStyle.BorderLeft = BorderStyle.Thin
         headerStyle.WrapText = True
         '设置默认值：加粗 11号 边框
         row = curSheet.CreateRow(0)
