@@ -77,7 +77,7 @@ Partial Public Class DataOutput
                     End Select
 
                     sheetNum += 1
-                    ct = 0
+                    ct = 1
                 End If
 
             Next
@@ -589,7 +589,7 @@ Partial Public Class DataOutput
         cellStyle.BorderBottom = BorderStyle.Thin
         cellStyle.BorderRight = BorderStyle.Thin
         cellStyle.BorderTop = BorderStyle.Thin
-        cellStyle.BorderBottom = BorderStyle.Thin
+        cellStyle.BorderLeft = BorderStyle.Thin
         cellStyle.WrapText = True
 
         Dim row As HSSFRow = CType(curSheet.CreateRow(0), HSSFRow)
