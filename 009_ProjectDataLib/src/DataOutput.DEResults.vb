@@ -319,7 +319,7 @@ Partial Public Class DataOutput
         style.BorderBottom = BorderStyle.Thin
         style.BorderRight = BorderStyle.Thin
         style.BorderTop = BorderStyle.Thin
-        style.BorderBottom = BorderStyle.Thin
+        style.BorderLeft = BorderStyle.Thin
         style.WrapText = True '自动换行
 
         Dim curRow As HSSFRow
