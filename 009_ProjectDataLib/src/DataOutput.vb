@@ -192,11 +192,11 @@ Partial Public Class DataOutput
             ' False or throws, this file stays on disk holding only the three sheets built so
             ' far.
             Try
-                Dim file As New FileStream(filename, FileMode.Create)
-                workbook.Write(file)
-                file.Close()
-                file.Dispose()
-                file = Nothing
+                Using file As New FileStream(filename, FileMode.Create)
+                    workbook.Write(file)
+                    file.Close()
+                    file.Dispose()
+                End Using
             Catch ex As IOException
                 ' Only IOException is caught here. Other exceptions, such as an
                 ' UnauthorizedAccessException, reach the caller.
@@ -354,7 +354,8 @@ Partial Public Class DataOutput
             db.QueryInterfacePara(sql, ds, "")
             CreateGJRows(ds, workbook, sheet, rowNo)
         Catch ex As Exception
-
+            ClearData()
+            Return False
         End Try
 
         '7.添加安装分部分项
@@ -376,7 +377,7 @@ Partial Public Class DataOutput
                 ' match.
                 sql = "select d.tz_nr,c.* from (
 select b.qd_no,b.qd_name,b.qd_dw,b.property,a.* from ins_compute_zdy_result as a
-left join pub_cpt_item_detail as b on a.pid =b.id and a.result<>'0'
+left join pub_cpt_item_detail as b on a.pid =b.id where a.result<>'0'
 ) as c
 left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no"
 
@@ -393,11 +394,11 @@ left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no"
         ' leaves exactly one complete workbook. An IOException here returns False without
         ' calling ClearData.
         Try
-            Dim file As New FileStream(filename, FileMode.Create)
-            workbook.Write(file)
-            file.Close()
-            file.Dispose()
-            file = Nothing
+            Using file As New FileStream(filename, FileMode.Create)
+                workbook.Write(file)
+                file.Close()
+                file.Dispose()
+            End Using
         Catch ex As IOException
             Return False
         End Try
