@@ -131,8 +131,8 @@ Partial Public Class DataOutput
                 ' Incremented after naming, so the new sheet uses the number passed in and the
                 ' ByRef argument returns the next number.
                 sheetNum += 1
-                '新页从第0行开始
-                rowNum = 0
+                '新页从第1行开始
+                rowNum = 1
             End If
         Next
     End Sub
