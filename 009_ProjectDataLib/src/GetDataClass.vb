@@ -135,11 +135,15 @@ Public Class GetDataClass
             ' The ASCII colon is changed to the full-width one, so both spellings match the label
             ' searched for on the next line.
             remark = remark.Replace(":", "：")
-            ' Takes the label plus the two characters after it. The label is 5 characters, so 7 in
+            ' Takes the label plus up to two characters after it. The label is 5 characters, so at most 7 in
             ' all. Example: "墙增加层数:12层" becomes "墙增加层数：12层" and yields "增加层数：12". The query only
-            ' requires the bare words. If the label with a colon is absent, IndexOf returns -1 and
-            ' Substring throws. It also throws if fewer than two characters follow.
-            Dim value As String = remark.Substring(remark.IndexOf("增加层数："), addFloorName.Length + 2)
+            ' requires the bare words. A remark without the label and colon is skipped, and when
+            ' fewer than two characters follow, only those are taken.
+            Dim labelIndex As Integer = remark.IndexOf("增加层数：")
+            If labelIndex < 0 Then
+                Continue For
+            End If
+            Dim value As String = remark.Substring(labelIndex, Math.Min(addFloorName.Length + 2, remark.Length - labelIndex))
             addCol.Add(value, strkey)
         Next
     End Sub
@@ -167,7 +171,7 @@ Public Class GetDataClass
             result.qdde_orderid = 1
             ' A bill is its own parent, so a bill and its norms share the same parent_no.
             result.parent_no = result.qd_no
-            result.Parent_name = result.Parent_name
+            result.Parent_name = result.qd_na
             result.countitem = ""
             ' When a bill number is listed under more than one division, the first one read is
             ' kept.
@@ -205,8 +209,10 @@ Public Class GetDataClass
             result.qdde_orderid = 2
             result.countitem = ""
             ' The key is the owning bill number, a comma, then the norm number, so one norm under
-            ' two bills gives two entries. A repeated pair makes Add throw.
-            dekcol.Add(result, result.parent_no & "," & result.qd_no)
+            ' two bills gives two entries. For a repeated pair the first one read is kept.
+            If Not dekcol.Contains(result.parent_no & "," & result.qd_no) Then
+                dekcol.Add(result, result.parent_no & "," & result.qd_no)
+            End If
         Next
         dataset.Dispose()
         dataset = Nothing
