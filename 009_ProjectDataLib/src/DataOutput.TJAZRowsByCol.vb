@@ -117,8 +117,8 @@ Partial Public Class DataOutput
             ' rows on the first sheet.
             If rowIndex >= 65535 Then
                 ' Only the listed types open a new sheet. For any other type, curSheet is
-                ' unchanged and rowIndex still goes back to 0, so writing continues on the same
-                ' sheet from row 0.
+                ' unchanged and rowIndex still goes back to 1, so writing continues on the same
+                ' sheet from row 1.
                 Select Case type
                     Case "土建"
                         curSheet = CType(workbook.CreateSheet("土建结果" & sheetNum), HSSFSheet)
@@ -138,7 +138,7 @@ Partial Public Class DataOutput
                 ' The number is used in the sheet name before it is incremented. A later rollover
                 ' in the same export therefore gets a distinct name.
                 sheetNum += 1
-                rowIndex = 0
+                rowIndex = 1
             End If
         Next
     End Sub
@@ -216,7 +216,7 @@ Partial Public Class DataOutput
                 If rowIndex >= 65535 Then
                     ' The types here differ from CreateTJAZRowsBOAO. There is no installation
                     ' case, but the two plain bill types are added. Any other type keeps the
-                    ' current sheet and restarts at row 0.
+                    ' current sheet and restarts at row 1.
                     Select Case type
                         Case "土建"
                             curSheet = CType(workbook.CreateSheet("土建结果" & sheetNum), HSSFSheet)
@@ -235,7 +235,7 @@ Partial Public Class DataOutput
                             ExcelHead(workbook, curSheet, "措施清单")
                     End Select
                     sheetNum += 1
-                    rowIndex = 0
+                    rowIndex = 1
                 End If
             Next
         Next
