@@ -41,7 +41,7 @@ Partial Public Class DataOutput
         style.BorderBottom = NPOI.SS.UserModel.BorderStyle.Thin
         style.BorderRight = NPOI.SS.UserModel.BorderStyle.Thin
         style.BorderTop = NPOI.SS.UserModel.BorderStyle.Thin
-        style.BorderBottom = NPOI.SS.UserModel.BorderStyle.Thin
+        style.BorderLeft = NPOI.SS.UserModel.BorderStyle.Thin
         style.WrapText = True
 
         ' Column order here is the order the row writers must fill: qd_no, countitem, TQD, remark,
@@ -127,7 +127,7 @@ Partial Public Class DataOutput
         style.BorderBottom = NPOI.SS.UserModel.BorderStyle.Thin
         style.BorderRight = NPOI.SS.UserModel.BorderStyle.Thin
         style.BorderTop = NPOI.SS.UserModel.BorderStyle.Thin
-        style.BorderBottom = NPOI.SS.UserModel.BorderStyle.Thin
+        style.BorderLeft = NPOI.SS.UserModel.BorderStyle.Thin
         style.WrapText = True
 
         ' Header for 17 columns, 0 to 16, each matching one width set above.
