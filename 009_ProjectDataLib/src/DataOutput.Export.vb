@@ -497,7 +497,6 @@ Partial Public Class DataOutput
         ''钢筋结果
         Dim gjdt As DataSet = Nothing
         Dim gjsql As String = String.Empty
-        ' Failures in the steel section are swallowed, so they never change the True result.
         Try
             ele = "钢筋"
             'sheet中放钢筋结果
@@ -510,6 +509,8 @@ Partial Public Class DataOutput
             db.QueryInterfacePara(gjsql, gjdt, "")
             CreateGJRows(gjdt, book, printsheet, i)
         Catch ex As Exception
+            ClearData()
+            Return False
         End Try
 
 
@@ -525,12 +526,11 @@ Partial Public Class DataOutput
                 printsheet = book.CreateSheet("安装结果1")
                 ExcelAZHead(book, printsheet, "云帆计算结果")
 
-                ' Because result<>'0' is in the ON clause, zero-result rows of
-                ' ins_compute_zdy_result are still returned, only with empty item fields. The
+                ' Zero-result rows of ins_compute_zdy_result are left out. The
                 ' outer join to sys_qd_xmtz2 keeps items that have no feature text.
                 gjsql = "select d.tz_nr,c.* from (
 select b.qd_no,b.qd_name,b.qd_dw,b.property,a.* from ins_compute_zdy_result as a
-left join pub_cpt_item_detail as b on a.pid =b.id and a.result<>'0'
+left join pub_cpt_item_detail as b on a.pid =b.id where a.result<>'0'
 ) as c
 left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no"
                 db.SqlParameters.Clear()
