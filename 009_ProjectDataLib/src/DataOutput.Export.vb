@@ -541,11 +541,11 @@ left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no"
         Catch ex As Exception
         End Try
         Try
-            Dim fs As FileStream = New FileStream(filename, FileMode.Create)
-            book.Write(fs)
-            fs.Close()
-            fs.Dispose()
-            fs = Nothing
+            Using fs As FileStream = New FileStream(filename, FileMode.Create)
+                book.Write(fs)
+                fs.Close()
+                fs.Dispose()
+            End Using
         Catch ex As IOException
             ClearData()
             Return False
@@ -655,11 +655,11 @@ as c left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no and d.tz_nr<>''"
         CreateTJAZRowsByCol(colDe, ele, book, printsheet, i)
 
         Try
-            Dim fs As FileStream = New FileStream(filename, FileMode.Create)
-            book.Write(fs)
-            fs.Close()
-            fs.Dispose()
-            fs = Nothing
+            Using fs As FileStream = New FileStream(filename, FileMode.Create)
+                book.Write(fs)
+                fs.Close()
+                fs.Dispose()
+            End Using
         Catch ex As IOException
             Return False
         End Try

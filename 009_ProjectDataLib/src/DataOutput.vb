@@ -594,11 +594,11 @@ left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no and d.tz_nr<>''"
 
 
         Try
-            Dim file As New FileStream(filename, FileMode.Create)
-            workbook.Write(file)
-            file.Close()
-            file.Dispose()
-            file = Nothing
+            Using file As New FileStream(filename, FileMode.Create)
+                workbook.Write(file)
+                file.Close()
+                file.Dispose()
+            End Using
         Catch ex As IOException
             Return False
         End Try
