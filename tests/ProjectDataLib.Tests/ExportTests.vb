@@ -37,6 +37,29 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub ExportSLMX_ProjectWithABillUnderTwoDivisionsAndAFloorNoteWithoutColon()
+        Using db As New ProjectDb("insert into pub_fb values(2,'模板工程',2)",
+                                  "insert into pub_qdk values(2,0,'010502001','矩形柱','m3',4)",
+                                  "insert into ins_compute_result_naviswork values(9,11,3,3,'','框架柱','1',103,'KZ1','A/3','0.5*0.5*3',0.75,103,7,'增加层数2层','')")
+            Dim xls As String = Path.Combine(db.Folder, "out.xls")
+            Assert.True(New DataOutput(db.DbPath, db.DbPath).ExportSLMX(xls))
+            ' The norm of the bill listed twice is still found, and the note is kept as written.
+            Dim sheet = ProjectDb.ReadBook(xls).GetSheet("土建结果1")
+            Assert.Contains(Enumerable.Range(1, sheet.LastRowNum).Select(Function(r) sheet.GetRow(r)),
+                            Function(r) r.GetCell(2).ToString() = "现浇混凝土 矩形柱" AndAlso r.GetCell(19).ToString() = "增加层数2层")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportSLMX_LeavesZeroInstallationResultsOut()
+        Using db As New ProjectDb("insert into ins_compute_zdy_result values(2,50,1,1,'','框架柱','1',102,'KZ2','A/2','0',0,102,2,'','')")
+            Dim xls As String = Path.Combine(db.Folder, "out.xls")
+            Assert.True(New DataOutput(db.DbPath, db.DbPath).ExportSLMX(xls))
+            Assert.Equal(1, ProjectDb.ReadBook(xls).GetSheet("安装结果1").LastRowNum)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExportSLMX1_CalledFirstWritesTheCombinedRebarAndInstallationSheets()
         Using db As New ProjectDb()
             g_db = Nothing
