@@ -543,8 +543,6 @@ left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no"
         Try
             Using fs As FileStream = New FileStream(filename, FileMode.Create)
                 book.Write(fs)
-                fs.Close()
-                fs.Dispose()
             End Using
         Catch ex As IOException
             ClearData()
@@ -657,8 +655,6 @@ as c left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no and d.tz_nr<>''"
         Try
             Using fs As FileStream = New FileStream(filename, FileMode.Create)
                 book.Write(fs)
-                fs.Close()
-                fs.Dispose()
             End Using
         Catch ex As IOException
             Return False

@@ -194,8 +194,6 @@ Partial Public Class DataOutput
             Try
                 Using file As New FileStream(filename, FileMode.Create)
                     workbook.Write(file)
-                    file.Close()
-                    file.Dispose()
                 End Using
             Catch ex As IOException
                 ' Only IOException is caught here. Other exceptions, such as an
@@ -396,8 +394,6 @@ left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no"
         Try
             Using file As New FileStream(filename, FileMode.Create)
                 workbook.Write(file)
-                file.Close()
-                file.Dispose()
             End Using
         Catch ex As IOException
             Return False
@@ -596,8 +592,6 @@ left join sys_qd_xmtz2 as d on c.qd_no=d.fx_no and d.tz_nr<>''"
         Try
             Using file As New FileStream(filename, FileMode.Create)
                 workbook.Write(file)
-                file.Close()
-                file.Dispose()
             End Using
         Catch ex As IOException
             Return False
