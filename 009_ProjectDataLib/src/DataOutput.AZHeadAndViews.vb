@@ -15,7 +15,7 @@ Partial Public Class DataOutput
         Dim titleCellStyle As HSSFCellStyle
         titleFont = workbook.CreateFont()
         titleFont.FontHeightInPoints = 16
-        titleFont.Boldweight = CType(FontBoldWeight.Bold, Int16)
+        titleFont.Boldweight = FontBoldWeight.Bold
         titleCellStyle = workbook.CreateCellStyle()
         titleCellStyle.SetFont(titleFont)
         titleCellStyle.Alignment = HorizontalAlignment.CenterSelection
@@ -47,7 +47,7 @@ Partial Public Class DataOutput
         ' The header cells use this 11 pt bold style with thin borders on all sides.
         titleFont = workbook.CreateFont()
         titleFont.FontHeightInPoints = 11
-        titleFont.Boldweight = CType(FontBoldWeight.Bold, Int16)
+        titleFont.Boldweight = FontBoldWeight.Bold
         titleCellStyle = workbook.CreateCellStyle()
         titleCellStyle.SetFont(titleFont)
         titleCellStyle.Alignment = HorizontalAlignment.Center

@@ -270,7 +270,7 @@ Partial Public Class DataOutput
         Dim font As HSSFFont = workbook.CreateFont()
         font.FontHeightInPoints = 16
         ' A weight of 700 is bold.
-        font.Boldweight = 700
+        font.Boldweight = FontBoldWeight.Bold
         Dim style As HSSFCellStyle = workbook.CreateCellStyle()
         style.SetFont(font)
 
@@ -311,7 +311,7 @@ Partial Public Class DataOutput
         ' the earlier ones are separate workbook objects.
         font = workbook.CreateFont()
         font.FontHeightInPoints = 11
-        font.Boldweight = 700
+        font.Boldweight = FontBoldWeight.Bold
         style = workbook.CreateCellStyle()
         style.SetFont(font)
 

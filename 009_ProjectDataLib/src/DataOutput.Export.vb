@@ -17,7 +17,7 @@ Partial Public Class DataOutput
         Dim style As HSSFCellStyle
         font = workbook.CreateFont '定义一个NPOI字体类
         font.FontHeightInPoints = 16
-        font.Boldweight = 700
+        font.Boldweight = FontBoldWeight.Bold
         style = workbook.CreateCellStyle
         style.SetFont(font)
         style.Alignment = NPOI.SS.UserModel.HorizontalAlignment.CenterSelection
@@ -34,7 +34,7 @@ Partial Public Class DataOutput
 
         font = workbook.CreateFont '定义一个NPOI字体类
         font.FontHeightInPoints = 11
-        font.Boldweight = 700
+        font.Boldweight = FontBoldWeight.Bold
         style = workbook.CreateCellStyle
         style.SetFont(font)
         style.Alignment = NPOI.SS.UserModel.HorizontalAlignment.Center
@@ -94,7 +94,7 @@ Partial Public Class DataOutput
         Dim style As HSSFCellStyle
         font = workbook.CreateFont '定义一个NPOI字体类
         font.FontHeightInPoints = 16
-        font.Boldweight = 700
+        font.Boldweight = FontBoldWeight.Bold
         style = workbook.CreateCellStyle
         style.SetFont(font)
         style.Alignment = NPOI.SS.UserModel.HorizontalAlignment.CenterSelection
@@ -120,7 +120,7 @@ Partial Public Class DataOutput
         curSheet.SetColumnWidth(16, 3840)
         font = workbook.CreateFont '定义一个NPOI字体类
         font.FontHeightInPoints = 11
-        font.Boldweight = 700
+        font.Boldweight = FontBoldWeight.Bold
         style = workbook.CreateCellStyle
         style.SetFont(font)
         style.Alignment = NPOI.SS.UserModel.HorizontalAlignment.Center

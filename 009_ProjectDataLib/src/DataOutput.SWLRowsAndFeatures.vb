@@ -548,8 +548,8 @@ Partial Public Class DataOutput
 
         Dim font As HSSFFont = CType(workbook.CreateFont(), HSSFFont)
         font.FontHeightInPoints = 16
-        font.Boldweight = CShort(700)
-        Dim cellStyle As HSSFCellStyle = CType(workbook.CreateCellStyle(), HSSFCellStyle)
+        font.Boldweight = FontBoldWeight.Bold
+        Dim cellStyle As HSSFCellStyle = workbook.CreateCellStyle()
         cellStyle.SetFont(font)
         cellStyle.Alignment = HorizontalAlignment.CenterSelection
         cellStyle.VerticalAlignment = VerticalAlignment.Center
@@ -581,7 +581,7 @@ Partial Public Class DataOutput
         ' This second font and style are the ones assigned to the header cells.
         font = CType(workbook.CreateFont(), HSSFFont)
         font.FontHeightInPoints = 11
-        font.Boldweight = CShort(700)
+        font.Boldweight = FontBoldWeight.Bold
 
         cellStyle = CType(workbook.CreateCellStyle(), HSSFCellStyle)
         cellStyle.SetFont(font)
