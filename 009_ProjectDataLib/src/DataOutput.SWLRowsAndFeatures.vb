@@ -19,7 +19,7 @@ Partial Public Class DataOutput
         Dim col As New Collection
         For Each rowData As ArrayList In list
             For Each sr As DataResluts In rowData
-                row = CType(curSheet.CreateRow(ct), HSSFRow)
+                row = curSheet.CreateRow(ct)
                 ct += 1
                 Dim qdname As String = ""
                 Dim TQD As String = ""
@@ -30,37 +30,37 @@ Partial Public Class DataOutput
                     ' Overwrites sr.qd_no, so column 0 receives the renumbered code.
                     sr.qd_no = GetQDNb(col, sr.qd_no)
                 End If
-                cell = CType(row.CreateCell(0), HSSFCell)
+                cell = row.CreateCell(0)
                 cell.SetCellValue(sr.qd_no)
-                cell = CType(row.CreateCell(1), HSSFCell)
+                cell = row.CreateCell(1)
                 cell.SetCellValue(sr.countitem)
-                cell = CType(row.CreateCell(2), HSSFCell)
+                cell = row.CreateCell(2)
                 cell.SetCellValue(sr.resultNo)
-                cell = CType(row.CreateCell(3), HSSFCell)
+                cell = row.CreateCell(3)
                 cell.SetCellValue(sr.itemid)
-                cell = CType(row.CreateCell(4), HSSFCell)
+                cell = row.CreateCell(4)
                 cell.SetCellValue(sr.cptclass)
-                cell = CType(row.CreateCell(5), HSSFCell)
+                cell = row.CreateCell(5)
                 cell.SetCellValue(sr.floorfrom)
 
-                cell = CType(row.CreateCell(6), HSSFCell)
+                cell = row.CreateCell(6)
                 cell.SetCellValue(sr.floorto)
 
-                cell = CType(row.CreateCell(7), HSSFCell)
+                cell = row.CreateCell(7)
                 cell.SetCellValue(sr.position)
-                cell = CType(row.CreateCell(8), HSSFCell)
+                cell = row.CreateCell(8)
                 cell.SetCellValue(sr.Gj_name)
-                cell = CType(row.CreateCell(9), HSSFCell)
+                cell = row.CreateCell(9)
                 cell.SetCellValue(sr.fid)
-                cell = CType(row.CreateCell(10), HSSFCell)
+                cell = row.CreateCell(10)
                 cell.SetCellValue(sr.TQD)
-                cell = CType(row.CreateCell(11), HSSFCell)
+                cell = row.CreateCell(11)
                 cell.SetCellValue(sr.remark)
-                cell = CType(row.CreateCell(12), HSSFCell)
+                cell = row.CreateCell(12)
                 cell.SetCellValue(sr.dw)
-                cell = CType(row.CreateCell(13), HSSFCell)
+                cell = row.CreateCell(13)
                 cell.SetCellValue(sr.result)
-                cell = CType(row.CreateCell(14), HSSFCell)
+                cell = row.CreateCell(14)
                 cell.SetCellValue(sr.formula)
                 ' ct is the index of the next row. An .xls sheet holds at most 65536 rows, so a
                 ' new sheet starts once ct reaches 65535, i.e. after row 65534 is written.
@@ -69,10 +69,10 @@ Partial Public Class DataOutput
                         Case "实物量明细表"
                             ' sheetNum is appended so each sheet name stays unique in the
                             ' workbook. It is incremented only after use.
-                            curSheet = CType(workbook.CreateSheet("实物量明细表" & sheetNum), HSSFSheet)
+                            curSheet = workbook.CreateSheet("实物量明细表" & sheetNum)
                             ExcelSWLHead(workbook, curSheet, "实物量明细表")
                         Case "实物量汇总表"
-                            curSheet = CType(workbook.CreateSheet("实物量汇总表" & sheetNum), HSSFSheet)
+                            curSheet = workbook.CreateSheet("实物量汇总表" & sheetNum)
                             ExcelSWLHead(workbook, curSheet, "实物量汇总表")
                     End Select
 
@@ -497,39 +497,39 @@ Partial Public Class DataOutput
         Dim row As HSSFRow
         Dim cell As HSSFCell
         For Each sr As DataResult In colDataResult
-            row = CType(curSheet.CreateRow(ct), HSSFRow)
+            row = curSheet.CreateRow(ct)
             ct += 1
-            cell = CType(row.CreateCell(0), HSSFCell)
+            cell = row.CreateCell(0)
             cell.SetCellValue(sr.tz_nr)
-            cell = CType(row.CreateCell(1), HSSFCell)
+            cell = row.CreateCell(1)
             cell.SetCellValue(sr.qd_no)
-            cell = CType(row.CreateCell(2), HSSFCell)
+            cell = row.CreateCell(2)
             cell.SetCellValue(sr.qd_name)
-            cell = CType(row.CreateCell(3), HSSFCell)
+            cell = row.CreateCell(3)
             cell.SetCellValue(sr.qd_dw)
-            cell = CType(row.CreateCell(4), HSSFCell)
+            cell = row.CreateCell(4)
             cell.SetCellValue(sr.prop)
-            cell = CType(row.CreateCell(5), HSSFCell)
+            cell = row.CreateCell(5)
             cell.SetCellValue(sr.formula)
-            cell = CType(row.CreateCell(6), HSSFCell)
+            cell = row.CreateCell(6)
             cell.SetCellValue(sr.result)
-            cell = CType(row.CreateCell(7), HSSFCell)
+            cell = row.CreateCell(7)
             cell.SetCellValue(sr.cptClass)
-            cell = CType(row.CreateCell(8), HSSFCell)
+            cell = row.CreateCell(8)
             cell.SetCellValue(sr.remark)
-            cell = CType(row.CreateCell(9), HSSFCell)
+            cell = row.CreateCell(9)
             cell.SetCellValue(sr.TQD)
 
             If ct >= 65535 Then
                 Select Case type
                     Case "土建"
-                        curSheet = CType(workbook.CreateSheet("土建结果" & sheetNum), HSSFSheet)
+                        curSheet = workbook.CreateSheet("土建结果" & sheetNum)
                         ExcelHead(workbook, curSheet, "计算结果")
                     Case "分部清单含定额"
-                        curSheet = CType(workbook.CreateSheet("分部清单含定额" & sheetNum), HSSFSheet)
+                        curSheet = workbook.CreateSheet("分部清单含定额" & sheetNum)
                         ExcelHead(workbook, curSheet, "分部清单含定额")
                     Case "措施清单含定额"
-                        curSheet = CType(workbook.CreateSheet("措施清单含定额" & sheetNum), HSSFSheet)
+                        curSheet = workbook.CreateSheet("措施清单含定额" & sheetNum)
                         ExcelHead(workbook, curSheet, "措施清单含定额")
                 End Select
                 sheetNum += 1
@@ -546,7 +546,7 @@ Partial Public Class DataOutput
     Private Sub ExcelHead(workbook As HSSFWorkbook, curSheet As HSSFSheet, headStr As String)
         curSheet.DisplayGridlines = False
 
-        Dim font As HSSFFont = CType(workbook.CreateFont(), HSSFFont)
+        Dim font As HSSFFont = workbook.CreateFont()
         font.FontHeightInPoints = 16
         font.Boldweight = FontBoldWeight.Bold
         Dim cellStyle As HSSFCellStyle = workbook.CreateCellStyle()
@@ -579,11 +579,11 @@ Partial Public Class DataOutput
         curSheet.SetColumnWidth(20, 30 * 128)
 
         ' This second font and style are the ones assigned to the header cells.
-        font = CType(workbook.CreateFont(), HSSFFont)
+        font = workbook.CreateFont()
         font.FontHeightInPoints = 11
         font.Boldweight = FontBoldWeight.Bold
 
-        cellStyle = CType(workbook.CreateCellStyle(), HSSFCellStyle)
+        cellStyle = workbook.CreateCellStyle()
         cellStyle.SetFont(font)
         cellStyle.Alignment = HorizontalAlignment.Center
         cellStyle.BorderBottom = BorderStyle.Thin
@@ -592,70 +592,70 @@ Partial Public Class DataOutput
         cellStyle.BorderLeft = BorderStyle.Thin
         cellStyle.WrapText = True
 
-        Dim row As HSSFRow = CType(curSheet.CreateRow(0), HSSFRow)
+        Dim row As HSSFRow = curSheet.CreateRow(0)
 
 
-        Dim cell As HSSFCell = CType(row.CreateCell(0), HSSFCell)
+        Dim cell As HSSFCell = row.CreateCell(0)
         cell.SetCellValue("tz_nr")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(1), HSSFCell)
+        cell = row.CreateCell(1)
         cell.SetCellValue("qd_no")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(2), HSSFCell)
+        cell = row.CreateCell(2)
         cell.SetCellValue("qd_name")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(3), HSSFCell)
+        cell = row.CreateCell(3)
         cell.SetCellValue("qd_dw")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(4), HSSFCell)
+        cell = row.CreateCell(4)
         cell.SetCellValue("qd_type")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(5), HSSFCell)
+        cell = row.CreateCell(5)
         cell.SetCellValue("id")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(6), HSSFCell)
+        cell = row.CreateCell(6)
         cell.SetCellValue("pid")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(7), HSSFCell)
+        cell = row.CreateCell(7)
         cell.SetCellValue("floorfrom")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(8), HSSFCell)
+        cell = row.CreateCell(8)
         cell.SetCellValue("floorto")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(9), HSSFCell)
+        cell = row.CreateCell(9)
         cell.SetCellValue("papername")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(10), HSSFCell)
+        cell = row.CreateCell(10)
         cell.SetCellValue("cptclass")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(11), HSSFCell)
+        cell = row.CreateCell(11)
         cell.SetCellValue("fno")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(12), HSSFCell)
+        cell = row.CreateCell(12)
         cell.SetCellValue("fid")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(13), HSSFCell)
+        cell = row.CreateCell(13)
         cell.SetCellValue("name")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(14), HSSFCell)
+        cell = row.CreateCell(14)
         cell.SetCellValue("position")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(15), HSSFCell)
+        cell = row.CreateCell(15)
         cell.SetCellValue("formula")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(16), HSSFCell)
+        cell = row.CreateCell(16)
         cell.SetCellValue("result")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(17), HSSFCell)
+        cell = row.CreateCell(17)
         cell.SetCellValue("pfid")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(18), HSSFCell)
+        cell = row.CreateCell(18)
         cell.SetCellValue("orderid")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(19), HSSFCell)
+        cell = row.CreateCell(19)
         cell.SetCellValue("remark")
         cell.CellStyle = cellStyle
-        cell = CType(row.CreateCell(20), HSSFCell)
+        cell = row.CreateCell(20)
         cell.SetCellValue("TQD")
         cell.CellStyle = cellStyle
         curSheet.PrintSetup.Landscape = False

@@ -22,9 +22,9 @@ Partial Public Class DataOutput
         Dim excelRow As HSSFRow
         Dim excelCell As HSSFCell
         For rowNum As Integer = 0 To ds.Tables(0).Rows.Count - 1
-            excelRow = CType(curSheet.CreateRow(rowIndex), HSSFRow)
+            excelRow = curSheet.CreateRow(rowIndex)
             rowIndex += 1
-            excelCell = CType(excelRow.CreateCell(0), HSSFCell)
+            excelCell = excelRow.CreateCell(0)
             ' A DBNull field is skipped, so its cell is created but left blank rather than holding
             ' an empty string.
             If ds.Tables(0).Rows(rowNum)(0) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(0)) Then
@@ -32,83 +32,83 @@ Partial Public Class DataOutput
                 ' type picks the SetCellValue overload and numeric fields stay numeric.
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(0).ToString())
             End If
-            excelCell = CType(excelRow.CreateCell(1), HSSFCell)
+            excelCell = excelRow.CreateCell(1)
             If ds.Tables(0).Rows(rowNum)(1) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(1)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(1))
             End If
-            excelCell = CType(excelRow.CreateCell(2), HSSFCell)
+            excelCell = excelRow.CreateCell(2)
             If ds.Tables(0).Rows(rowNum)(2) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(2)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(2))
             End If
-            excelCell = CType(excelRow.CreateCell(3), HSSFCell)
+            excelCell = excelRow.CreateCell(3)
             If ds.Tables(0).Rows(rowNum)(3) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(3)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(3))
             End If
-            excelCell = CType(excelRow.CreateCell(4), HSSFCell)
+            excelCell = excelRow.CreateCell(4)
             If ds.Tables(0).Rows(rowNum)(4) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(4)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(4))
             End If
-            excelCell = CType(excelRow.CreateCell(5), HSSFCell)
+            excelCell = excelRow.CreateCell(5)
             If ds.Tables(0).Rows(rowNum)(5) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(5)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(5))
             End If
-            excelCell = CType(excelRow.CreateCell(6), HSSFCell)
+            excelCell = excelRow.CreateCell(6)
             If ds.Tables(0).Rows(rowNum)(6) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(6)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(6))
             End If
-            excelCell = CType(excelRow.CreateCell(7), HSSFCell)
+            excelCell = excelRow.CreateCell(7)
             If ds.Tables(0).Rows(rowNum)(7) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(7)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(7))
             End If
-            excelCell = CType(excelRow.CreateCell(8), HSSFCell)
+            excelCell = excelRow.CreateCell(8)
             If ds.Tables(0).Rows(rowNum)(8) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(8)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(8))
             End If
-            excelCell = CType(excelRow.CreateCell(9), HSSFCell)
+            excelCell = excelRow.CreateCell(9)
             If ds.Tables(0).Rows(rowNum)(9) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(9)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(9))
             End If
-            excelCell = CType(excelRow.CreateCell(10), HSSFCell)
+            excelCell = excelRow.CreateCell(10)
             If ds.Tables(0).Rows(rowNum)(10) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(10)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(10))
             End If
-            excelCell = CType(excelRow.CreateCell(11), HSSFCell)
+            excelCell = excelRow.CreateCell(11)
             If ds.Tables(0).Rows(rowNum)(11) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(11)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(11))
             End If
-            excelCell = CType(excelRow.CreateCell(12), HSSFCell)
+            excelCell = excelRow.CreateCell(12)
             If ds.Tables(0).Rows(rowNum)(12) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(12)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(12))
             End If
-            excelCell = CType(excelRow.CreateCell(13), HSSFCell)
+            excelCell = excelRow.CreateCell(13)
             If ds.Tables(0).Rows(rowNum)(13) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(13)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(13))
             End If
-            excelCell = CType(excelRow.CreateCell(14), HSSFCell)
+            excelCell = excelRow.CreateCell(14)
             If ds.Tables(0).Rows(rowNum)(14) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(14)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(14))
             End If
-            excelCell = CType(excelRow.CreateCell(15), HSSFCell)
+            excelCell = excelRow.CreateCell(15)
             If ds.Tables(0).Rows(rowNum)(15) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(15)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(15))
             End If
-            excelCell = CType(excelRow.CreateCell(16), HSSFCell)
+            excelCell = excelRow.CreateCell(16)
             If ds.Tables(0).Rows(rowNum)(16) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(16)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(16))
             End If
-            excelCell = CType(excelRow.CreateCell(17), HSSFCell)
+            excelCell = excelRow.CreateCell(17)
             If ds.Tables(0).Rows(rowNum)(17) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(17)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(17))
             End If
-            excelCell = CType(excelRow.CreateCell(18), HSSFCell)
+            excelCell = excelRow.CreateCell(18)
             If ds.Tables(0).Rows(rowNum)(18) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(18)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(18))
             End If
-            excelCell = CType(excelRow.CreateCell(19), HSSFCell)
+            excelCell = excelRow.CreateCell(19)
             If ds.Tables(0).Rows(rowNum)(19) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(19)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(19))
             End If
-            excelCell = CType(excelRow.CreateCell(20), HSSFCell)
+            excelCell = excelRow.CreateCell(20)
             If ds.Tables(0).Rows(rowNum)(20) IsNot Nothing AndAlso Not IsDBNull(ds.Tables(0).Rows(rowNum)(20)) Then
                 excelCell.SetCellValue(ds.Tables(0).Rows(rowNum)(20))
             End If
@@ -121,16 +121,16 @@ Partial Public Class DataOutput
                 ' sheet from row 1.
                 Select Case type
                     Case "土建"
-                        curSheet = CType(workbook.CreateSheet("土建结果" & sheetNum), HSSFSheet)
+                        curSheet = workbook.CreateSheet("土建结果" & sheetNum)
                         ExcelHead(workbook, curSheet, "计算结果")
                     Case "分部清单含定额"
-                        curSheet = CType(workbook.CreateSheet("分部清单含定额" & sheetNum), HSSFSheet)
+                        curSheet = workbook.CreateSheet("分部清单含定额" & sheetNum)
                         ExcelHead(workbook, curSheet, "分部清单含定额")
                     Case "措施清单含定额"
-                        curSheet = CType(workbook.CreateSheet("措施清单含定额" & sheetNum), HSSFSheet)
+                        curSheet = workbook.CreateSheet("措施清单含定额" & sheetNum)
                         ExcelHead(workbook, curSheet, "措施清单含定额")
                     Case "安装"
-                        curSheet = CType(workbook.CreateSheet("安装结果" & sheetNum), HSSFSheet)
+                        curSheet = workbook.CreateSheet("安装结果" & sheetNum)
                         ' Only the installation type uses ExcelAZHead. The other types use
                         ' ExcelHead.
                         ExcelAZHead(workbook, curSheet, "星辰计算结果")
@@ -159,7 +159,7 @@ Partial Public Class DataOutput
         Dim hsRow As New Collection()
         For Each arrowlist As ArrayList In list
             For Each result As DataResluts In arrowlist
-                excelRow = CType(curSheet.CreateRow(rowIndex), HSSFRow)
+                excelRow = curSheet.CreateRow(rowIndex)
                 rowIndex += 1
                 Dim qdno As String = ""
                 Dim sbbodayNo As String = ""
@@ -169,49 +169,49 @@ Partial Public Class DataOutput
                     ' This overwrites qd_no on the result object itself, not only in the sheet.
                     result.qd_no = GetQDNb(hsRow, result.qd_no)
                 End If
-                excelCell = CType(excelRow.CreateCell(0), HSSFCell)
+                excelCell = excelRow.CreateCell(0)
                 ' Column 0 takes qdno as filled by GetTz. Column 1 takes qd_no after any rewrite
                 ' above.
                 excelCell.SetCellValue(qdno)
-                excelCell = CType(excelRow.CreateCell(1), HSSFCell)
+                excelCell = excelRow.CreateCell(1)
                 excelCell.SetCellValue(result.qd_no)
-                excelCell = CType(excelRow.CreateCell(2), HSSFCell)
+                excelCell = excelRow.CreateCell(2)
                 excelCell.SetCellValue(result.qd_na)
-                excelCell = CType(excelRow.CreateCell(3), HSSFCell)
+                excelCell = excelRow.CreateCell(3)
                 excelCell.SetCellValue(result.dw)
-                excelCell = CType(excelRow.CreateCell(4), HSSFCell)
+                excelCell = excelRow.CreateCell(4)
                 excelCell.SetCellValue(result.pro)
-                excelCell = CType(excelRow.CreateCell(5), HSSFCell)
+                excelCell = excelRow.CreateCell(5)
                 excelCell.SetCellValue(result.resultNo)
-                excelCell = CType(excelRow.CreateCell(6), HSSFCell)
+                excelCell = excelRow.CreateCell(6)
                 excelCell.SetCellValue(result.itemid)
-                excelCell = CType(excelRow.CreateCell(7), HSSFCell)
+                excelCell = excelRow.CreateCell(7)
                 excelCell.SetCellValue(result.floorfrom)
-                excelCell = CType(excelRow.CreateCell(8), HSSFCell)
+                excelCell = excelRow.CreateCell(8)
                 excelCell.SetCellValue(result.floorto)
-                excelCell = CType(excelRow.CreateCell(9), HSSFCell)
+                excelCell = excelRow.CreateCell(9)
                 excelCell.SetCellValue(result.papername)
-                excelCell = CType(excelRow.CreateCell(10), HSSFCell)
+                excelCell = excelRow.CreateCell(10)
                 excelCell.SetCellValue(result.cptclass)
-                excelCell = CType(excelRow.CreateCell(11), HSSFCell)
+                excelCell = excelRow.CreateCell(11)
                 excelCell.SetCellValue(result.fno)
-                excelCell = CType(excelRow.CreateCell(12), HSSFCell)
+                excelCell = excelRow.CreateCell(12)
                 excelCell.SetCellValue(result.fid)
-                excelCell = CType(excelRow.CreateCell(13), HSSFCell)
+                excelCell = excelRow.CreateCell(13)
                 excelCell.SetCellValue(result.Gj_name)
-                excelCell = CType(excelRow.CreateCell(14), HSSFCell)
+                excelCell = excelRow.CreateCell(14)
                 excelCell.SetCellValue(result.position)
-                excelCell = CType(excelRow.CreateCell(15), HSSFCell)
+                excelCell = excelRow.CreateCell(15)
                 excelCell.SetCellValue(result.formula)
-                excelCell = CType(excelRow.CreateCell(16), HSSFCell)
+                excelCell = excelRow.CreateCell(16)
                 excelCell.SetCellValue(result.result)
-                excelCell = CType(excelRow.CreateCell(17), HSSFCell)
+                excelCell = excelRow.CreateCell(17)
                 excelCell.SetCellValue(result.pfid)
-                excelCell = CType(excelRow.CreateCell(18), HSSFCell)
+                excelCell = excelRow.CreateCell(18)
                 excelCell.SetCellValue(result.qdde_orderid)
-                excelCell = CType(excelRow.CreateCell(19), HSSFCell)
+                excelCell = excelRow.CreateCell(19)
                 excelCell.SetCellValue(result.remark)
-                excelCell = CType(excelRow.CreateCell(20), HSSFCell)
+                excelCell = excelRow.CreateCell(20)
                 excelCell.SetCellValue(result.TQD)
                 If rowIndex >= 65535 Then
                     ' The types here differ from CreateTJAZRowsBOAO. There is no installation
@@ -219,19 +219,19 @@ Partial Public Class DataOutput
                     ' current sheet and restarts at row 1.
                     Select Case type
                         Case "土建"
-                            curSheet = CType(workbook.CreateSheet("土建结果" & sheetNum), HSSFSheet)
+                            curSheet = workbook.CreateSheet("土建结果" & sheetNum)
                             ExcelHead(workbook, curSheet, "计算结果")
                         Case "分部清单含定额"
-                            curSheet = CType(workbook.CreateSheet("分部清单含定额" & sheetNum), HSSFSheet)
+                            curSheet = workbook.CreateSheet("分部清单含定额" & sheetNum)
                             ExcelHead(workbook, curSheet, "分部清单含定额")
                         Case "措施清单含定额"
-                            curSheet = CType(workbook.CreateSheet("措施清单含定额" & sheetNum), HSSFSheet)
+                            curSheet = workbook.CreateSheet("措施清单含定额" & sheetNum)
                             ExcelHead(workbook, curSheet, "措施清单含定额")
                         Case "分部清单"
-                            curSheet = CType(workbook.CreateSheet("分部清单" & sheetNum), HSSFSheet)
+                            curSheet = workbook.CreateSheet("分部清单" & sheetNum)
                             ExcelHead(workbook, curSheet, "分部清单")
                         Case "措施清单"
-                            curSheet = CType(workbook.CreateSheet("措施清单" & sheetNum), HSSFSheet)
+                            curSheet = workbook.CreateSheet("措施清单" & sheetNum)
                             ExcelHead(workbook, curSheet, "措施清单")
                     End Select
                     sheetNum += 1
