@@ -139,7 +139,7 @@ Public Class GetDataClass
             ' all. Example: "墙增加层数:12层" becomes "墙增加层数：12层" and yields "增加层数：12". The query only
             ' requires the bare words. A remark without the label and colon is skipped, and when
             ' fewer than two characters follow, only those are taken.
-            Dim labelIndex As Integer = remark.IndexOf("增加层数：")
+            Dim labelIndex As Integer = remark.IndexOf(addFloorName)
             If labelIndex < 0 Then
                 Continue For
             End If
@@ -210,8 +210,9 @@ Public Class GetDataClass
             result.countitem = ""
             ' The key is the owning bill number, a comma, then the norm number, so one norm under
             ' two bills gives two entries. For a repeated pair the first one read is kept.
-            If Not dekcol.Contains(result.parent_no & "," & result.qd_no) Then
-                dekcol.Add(result, result.parent_no & "," & result.qd_no)
+            Dim key As String = result.parent_no & "," & result.qd_no
+            If Not dekcol.Contains(key) Then
+                dekcol.Add(result, key)
             End If
         Next
         dataset.Dispose()
