@@ -1465,7 +1465,7 @@ namespace RenreVia.UI.UC.Panel
             #region 下载字体库界面下载
 
             WebClient client = new WebClient();
-            NetworkCredential nc = new NetworkCredential("root", "<password>", "http://203.0.113.10");//ftp服务器文件夹用户名和文件夹密码
+            NetworkCredential nc = new NetworkCredential(WebConfigHelper.GetAppSettingsValue("FontsServerUser"), WebConfigHelper.GetAppSettingsValue("FontsServerPassword"), "http://203.0.113.10");//ftp服务器文件夹用户名和文件夹密码（设置项）
             client.Credentials = nc;
             string FTP_FileName = "http://static.download.example/fonts/Fonts.zip";
             string downloadFileName = "FontsBig.zip";
