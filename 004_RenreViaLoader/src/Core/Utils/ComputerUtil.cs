@@ -9,7 +9,7 @@ namespace RenreViaLoader.Core.Utils
     {
         /// <summary>
         /// Concatenates, with no separator, every unicast address of Ethernet adapters whose family
-        /// equals AddressFamily.Max. It returns an empty string when none match.
+        /// is InterNetwork (IPv4). It returns an empty string when none match.
         /// </summary>
         public static string getNetworkMax()
         {
@@ -23,7 +23,7 @@ namespace RenreViaLoader.Core.Utils
                     UnicastIPAddressInformationCollection col = pp.UnicastAddresses;
                     foreach (UnicastIPAddressInformation ua in col)
                     {
-                        if (ua.Address.AddressFamily == System.Net.Sockets.AddressFamily.Max) str += ua.Address.ToString();
+                        if (ua.Address.AddressFamily == System.Net.Sockets.AddressFamily.InterNetwork) str += ua.Address.ToString();
                     }
                 }
             }
