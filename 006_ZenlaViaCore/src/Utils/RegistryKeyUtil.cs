@@ -291,7 +291,7 @@ namespace ZenlaVia.Core.Utils
                 {
                     try
                     {
-                        nodeKeyClassesRoot.DeleteSubKey(item);
+                        nodeKeyClassesRoot.DeleteSubKeyTree(item);
                     }
                     catch (Exception ex)
                     {
