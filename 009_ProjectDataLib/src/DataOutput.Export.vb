@@ -246,7 +246,7 @@ Partial Public Class DataOutput
         End If
         Dim savePath As String = m_dialog.FileName
         Dim result As Boolean = ExpExcel(savePath)
-        MsgBox("导出算量明细成功", MsgBoxStyle.OkOnly, "提示")
+        MsgBox(If(result, "导出算量明细成功", "导出算量明细失败"), MsgBoxStyle.OkOnly, "提示")
     End Sub
 
     ''' <summary>
