@@ -715,7 +715,8 @@ namespace ZenlaVia.Core.Service
         private SvfNode ImportNodeWithPath(SvfNode targetNodeRoot, SvfNode sourceNode, SvfNode sourceNodeRoot, Material material)
         {
             SvfNode parent = sourceNode.Parent == sourceNodeRoot ? targetNodeRoot : ImportNodeWithPath(targetNodeRoot, sourceNode.Parent, sourceNodeRoot, material);
-            var node = parent.Children.FirstOrDefault(x => x.Name == sourceNode.Name);
+            // Path nodes are shared by name; a leaf is always imported, even beside one of the same name.
+            var node = sourceNode.Children?.Count > 0 ? parent.Children.FirstOrDefault(x => x.Name == sourceNode.Name) : null;
             if (node == null)
             {
                 node = parent.Children.ImportNode(sourceNode, null, false);
